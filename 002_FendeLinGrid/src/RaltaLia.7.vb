@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class RaltaLia
+    Inherits System.Windows.Forms.UserControl
+
+End Class

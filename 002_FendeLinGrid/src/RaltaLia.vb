@@ -1,0 +1,4 @@
+Partial Public Class RaltaLia
+    Inherits System.Windows.Forms.UserControl
+
+End Class
