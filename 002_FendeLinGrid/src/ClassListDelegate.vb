@@ -514,8 +514,8 @@ Public Class SortEventArgs
         End Set
     End Property
 
-    Private HVA As Infrastructure.HV
-    Property HV() As Infrastructure.HV
+    Private HVA As HV
+    Property HV() As HV
         Get
             HV = HVA
         End Get

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Sequential, not flags; All is its own value, 4.
 ''' </summary>
+Namespace Infrastructure
 Public Enum Position
   Top = 0
   Left
@@ -8,3 +9,4 @@ Public Enum Position
   Bottom
   All
 End Enum
+End Namespace

@@ -143,7 +143,7 @@ Partial Public Class RaltaLia
                         ' Copy with an empty selection does nothing, so whatever the clipboard
                         ' held before stays there.
                         If TextBoxEditer.SelectionLength > 0 Then
-                            Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
+                            System.Windows.Forms.Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
                         End If
                     Case Keys.X
                         ' Cut with an empty selection changes neither the clipboard nor the text.
@@ -152,7 +152,7 @@ Partial Public Class RaltaLia
                             ' saved first and put back afterwards. Without this, the caret would
                             ' jump to position 0 after every cut.
                             Dim Start As Integer = TextBoxEditer.SelectionStart
-                            Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
+                            System.Windows.Forms.Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
                             TextBoxEditer.Text = TextBoxEditer.Text.Remove(TextBoxEditer.SelectionStart, TextBoxEditer.SelectionLength)
                             TextBoxEditer.SelectionStart = Start
                         End If
@@ -162,9 +162,9 @@ Partial Public Class RaltaLia
                             ' caret moves past it. For example, "abcd" with the caret at 2 and
                             ' "XY" pasted gives "abXYcd" with the caret at 4.
                             Dim Start As Integer = TextBoxEditer.SelectionStart
-                            ' Clipboard.GetText gives an empty string when the clipboard holds no
+                            ' System.Windows.Forms.Clipboard.GetText gives an empty string when the clipboard holds no
                             ' text. Then nothing is inserted and the caret stays where it was.
-                            Dim Text As String = Clipboard.GetText
+                            Dim Text As String = System.Windows.Forms.Clipboard.GetText
                             TextBoxEditer.Text = TextBoxEditer.Text.Insert(TextBoxEditer.SelectionStart, Text)
                             TextBoxEditer.SelectionStart = Start + Text.Length
                         Else
@@ -173,7 +173,7 @@ Partial Public Class RaltaLia
                             ' selected (start 1, length 3) and "Z" on the clipboard becomes "aef",
                             ' then "aZef", with the caret at 2.
                             Dim Start As Integer = TextBoxEditer.SelectionStart
-                            Dim Text As String = Clipboard.GetText
+                            Dim Text As String = System.Windows.Forms.Clipboard.GetText
                             ' Text is assigned twice in this branch, so TextChanged, and with it
                             ' Editer_TextChanged, fires once for the removal and once for the
                             ' insert.

@@ -13,12 +13,12 @@ Partial Public Class RaltaLia
 
         ' The bar is identified by its exact runtime type name, so a subclass of VScrollBar or
         ' HScrollBar falls to Case Else and hv keeps its default value.
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -28,12 +28,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_EnabledChanged(sender As Object, e As System.EventArgs) Handles VScrollBar1.EnabledChanged, HScrollBar1.EnabledChanged
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -43,12 +43,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_GotFocus(sender As Object, e As System.EventArgs) Handles VScrollBar1.GotFocus, HScrollBar1.GotFocus
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -58,12 +58,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_Invalidated(sender As Object, e As System.Windows.Forms.InvalidateEventArgs) Handles VScrollBar1.Invalidated, HScrollBar1.Invalidated
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -73,12 +73,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles VScrollBar1.KeyDown, HScrollBar1.KeyDown
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -93,12 +93,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles VScrollBar1.KeyPress, HScrollBar1.KeyPress
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -111,12 +111,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles VScrollBar1.KeyUp, HScrollBar1.KeyUp
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -128,12 +128,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_Leave(sender As Object, e As System.EventArgs) Handles VScrollBar1.Leave, HScrollBar1.Leave
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -143,12 +143,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_LostFocus(sender As Object, e As System.EventArgs) Handles VScrollBar1.LostFocus, HScrollBar1.LostFocus
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -158,12 +158,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_MouseCaptureChanged(sender As Object, e As System.EventArgs) Handles VScrollBar1.MouseCaptureChanged, HScrollBar1.MouseCaptureChanged
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -180,12 +180,12 @@ Partial Public Class RaltaLia
         ' scroll bar.
         Drawing.IsMouseOnScrollbar = True
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -197,12 +197,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_MouseHover(sender As Object, e As System.EventArgs) Handles VScrollBar1.MouseHover, HScrollBar1.MouseHover
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -216,13 +216,13 @@ Partial Public Class RaltaLia
         ' off the scroll bars.
         Drawing.IsMouseOnScrollbar = False
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
                 ' The tip label is hidden only when the pointer leaves the vertical bar.
                 LabelTip.Hide()
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -235,12 +235,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles VScrollBar1.MouseWheel, HScrollBar1.MouseWheel
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -250,12 +250,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_PreviewKeyDown(sender As Object, e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles VScrollBar1.PreviewKeyDown, HScrollBar1.PreviewKeyDown
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -265,12 +265,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_Scroll(sender As Object, e As System.Windows.Forms.ScrollEventArgs) Handles VScrollBar1.Scroll, HScrollBar1.Scroll
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -284,12 +284,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_VisibleChanged(sender As Object, e As System.EventArgs) Handles VScrollBar1.VisibleChanged, HScrollBar1.VisibleChanged
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 
@@ -299,12 +299,12 @@ Partial Public Class RaltaLia
 
     Private Sub OnScrollBar1_ValueChanged(sender As Object, e As System.EventArgs) Handles VScrollBar1.ValueChanged, HScrollBar1.ValueChanged
 
-        Dim hv As Drawing.HV
+        Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
-                hv = Drawing.HV.Vertical
+                hv = HV.Vertical
             Case "HScrollBar"
-                hv = Drawing.HV.Horizontal
+                hv = HV.Horizontal
             Case Else
         End Select
 

@@ -63,7 +63,7 @@ Public Class Cell
             Dim posA As PositionInfo
             posA = CKG.KsFunction.PosFromIndex(Me.Row1, Me.Col1)
             ' A cell outside the displayed area yields an empty Rectangle instead of an exception.
-            If posA.OutOfCol = OutOfCellAreas.Nothing AndAlso posA.OutOfRow = OutOfCellAreas.Nothing Then
+            If posA.OutOfCol = OutOfRangePos.InRect AndAlso posA.OutOfRow = OutOfRangePos.InRect Then
                 Dim TempRect As Rectangle
                 ' Any failure reading DAT_ArrayCell is rethrown as InvalidAccessException with
                 ' Err044, and the original exception is not kept.
@@ -131,7 +131,7 @@ Public Class Cell
         CKG.DrawingA.MakeData()
         Dim posA As PositionInfo
         posA = CKG.KsFunction.PosFromIndex(Me.Row1, Me.Col1)
-        If posA.OutOfCol = OutOfCellAreas.Nothing AndAlso posA.OutOfRow = OutOfCellAreas.Nothing Then
+        If posA.OutOfCol = OutOfRangePos.InRect AndAlso posA.OutOfRow = OutOfRangePos.InRect Then
             Dim TempRect As Rectangle
             Try
                 TempRect = CKG.DrawingA.DAT_ArrayCell(CInt(posA.RowPos), CInt(posA.ColPos)).AreaRect
@@ -612,7 +612,7 @@ Public Class Cell
                                 If CKG.Cell(R, C).TopFrameStyle.Color <> Me.TopFrameStyle.Color Then
                                     CKG.Cell(R, C).TopFrameStyle.Color = Me.TopFrameStyle.Color
                                 End If
-                                If CKG.Cell(R, C).TopFrameStyle.CompoundArray <> Me.TopFrameStyle.CompoundArray Then
+                                If Not CKG.Cell(R, C).TopFrameStyle.CompoundArray.SequenceEqual(Me.TopFrameStyle.CompoundArray) Then
                                     CKG.Cell(R, C).TopFrameStyle.CompoundArray = Me.TopFrameStyle.CompoundArray
                                 End If
                                 If CKG.Cell(R, C).TopFrameStyle.Width <> Me.TopFrameStyle.Width Then
@@ -624,7 +624,7 @@ Public Class Cell
                                 If CKG.Cell(R, C).LeftFrameStyle.Color <> Me.LeftFrameStyle.Color Then
                                     CKG.Cell(R, C).LeftFrameStyle.Color = Me.LeftFrameStyle.Color
                                 End If
-                                If CKG.Cell(R, C).LeftFrameStyle.CompoundArray <> Me.LeftFrameStyle.CompoundArray Then
+                                If Not CKG.Cell(R, C).LeftFrameStyle.CompoundArray.SequenceEqual(Me.LeftFrameStyle.CompoundArray) Then
                                     CKG.Cell(R, C).LeftFrameStyle.CompoundArray = Me.LeftFrameStyle.CompoundArray
                                 End If
                                 If CKG.Cell(R, C).LeftFrameStyle.Width <> Me.LeftFrameStyle.Width Then
@@ -636,7 +636,7 @@ Public Class Cell
                                 If CKG.Cell(R, C).BottomFrameStyle.Color <> Me.BottomFrameStyle.Color Then
                                     CKG.Cell(R, C).BottomFrameStyle.Color = Me.BottomFrameStyle.Color
                                 End If
-                                If CKG.Cell(R, C).BottomFrameStyle.CompoundArray <> Me.BottomFrameStyle.CompoundArray Then
+                                If Not CKG.Cell(R, C).BottomFrameStyle.CompoundArray.SequenceEqual(Me.BottomFrameStyle.CompoundArray) Then
                                     CKG.Cell(R, C).BottomFrameStyle.CompoundArray = Me.BottomFrameStyle.CompoundArray
                                 End If
                                 If CKG.Cell(R, C).BottomFrameStyle.Width <> Me.BottomFrameStyle.Width Then
@@ -648,7 +648,7 @@ Public Class Cell
                                 If CKG.Cell(R, C).RightFrameStyle.Color <> Me.RightFrameStyle.Color Then
                                     CKG.Cell(R, C).RightFrameStyle.Color = Me.RightFrameStyle.Color
                                 End If
-                                If CKG.Cell(R, C).RightFrameStyle.CompoundArray <> Me.RightFrameStyle.CompoundArray Then
+                                If Not CKG.Cell(R, C).RightFrameStyle.CompoundArray.SequenceEqual(Me.RightFrameStyle.CompoundArray) Then
                                     CKG.Cell(R, C).RightFrameStyle.CompoundArray = Me.RightFrameStyle.CompoundArray
                                 End If
                                 If CKG.Cell(R, C).RightFrameStyle.Width <> Me.RightFrameStyle.Width Then

@@ -227,11 +227,11 @@ Public Class Col
     ''' </summary>
     ''' <value>セルの境界線の外観</value>
     ''' <returns>セルの境界線の外観</returns>
-    Public Property Appearance() As Infrastructure.CellFrameAppearance
+    Public Property Appearance() As CellFrameAppearance
         Get
             Return CKG.DicAppearance.GetValue(-1, Col1, CellKind.Column)
         End Get
-        Set(ByVal value As Infrastructure.CellFrameAppearance)
+        Set(ByVal value As CellFrameAppearance)
             For LoopC = Col1 To Col2
                 CKG.DicAppearance.Edit(-1, LoopC, CellKind.Column, Value)
             Next

@@ -39,7 +39,7 @@ Namespace Infrastructure
 
             End Select
             ' Any appearance other than Flat insets the area by one pixel on every side.
-            If DAT_GridFlameStyle.Appearance <> ButtonAppearance.Flat Then
+            If DAT_GridFlameStyle.Appearance <> GridFrameAppearance.Flat Then
                 DAT_GridFlameStyle.AreaRect.X += 1
                 DAT_GridFlameStyle.AreaRect.Y += 1
                 DAT_GridFlameStyle.AreaRect.Width -= 2

@@ -126,31 +126,31 @@ Partial Public Class Drawing
     ''' Picks an icon square for the cell, draws it at the left of ValueAreaRect and returns its
     ''' width, so the caller can offset what follows. Fit modes take the shorter side of the area
     ''' and round it down to the nearest step, up to the mode's own largest step. Example: a 40x30
-    ''' area under FitToCell gives 30, so a 24-pixel icon.
+    ''' area under ResizeOriginSize gives 30, so a 24-pixel icon.
     ''' </summary>
     Private Function DrawIcon(ByRef rectStyle As RectangleStyle, ByRef ValueAreaRect As Rectangle) As Integer
         Select Case CKG.DicIconSize.GetValue(rectStyle.RowIndex, rectStyle.ColIndex, CellKind.Cell)
-            Case IconSize.Original
+            Case IconSizes.FixOriginSize
                 DI_IconRect.Height = rectStyle.Icon.Height
-            Case IconSize.S16
+            Case IconSizes.Fix16
                 DI_IconRect.Height = 16
-            Case IconSize.S24
+            Case IconSizes.Fix24
                 DI_IconRect.Height = 24
-            Case IconSize.S32
+            Case IconSizes.Fix32
                 DI_IconRect.Height = 32
-            Case IconSize.S48
+            Case IconSizes.Fix48
                 DI_IconRect.Height = 48
-            Case IconSize.S72
+            Case IconSizes.Fix72
                 DI_IconRect.Height = 72
-            Case IconSize.S96
+            Case IconSizes.Fix96
                 DI_IconRect.Height = 96
-            Case IconSize.S128
+            Case IconSizes.Fix128
                 DI_IconRect.Height = 128
-            Case IconSize.S192
+            Case IconSizes.Fix192
                 DI_IconRect.Height = 192
-            Case IconSize.S256
+            Case IconSizes.Fix256
                 DI_IconRect.Height = 256
-            Case IconSize.FitToCell
+            Case IconSizes.ResizeOriginSize
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -182,12 +182,12 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 256
                 End Select
-                ' Only FitToCell also limits the size to the icon's own height, so that mode never
+                ' Only ResizeOriginSize also limits the size to the icon's own height, so that mode never
                 ' enlarges a small icon.
                 If DI_IconRect.Height > rectStyle.Icon.Size.Height Then
                     DI_IconRect.Height = rectStyle.Icon.Size.Height
                 End If
-            Case IconSize.FitHalf
+            Case IconSizes.Resize16
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -201,7 +201,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 16
                 End Select
-            Case IconSize.FitFromHalf
+            Case IconSizes.Resize24
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -217,7 +217,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 24
                 End Select
-            Case IconSize.FitSmall
+            Case IconSizes.Resize32
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -235,7 +235,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 32
                 End Select
-            Case IconSize.FitLarge
+            Case IconSizes.Resize48
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -255,7 +255,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 48
                 End Select
-            Case IconSize.FitToHalf
+            Case IconSizes.Resize72
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -277,7 +277,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 72
                 End Select
-            Case IconSize.FitFromHalf1
+            Case IconSizes.Resize96
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -301,7 +301,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 96
                 End Select
-            Case IconSize.FitFromHalf2
+            Case IconSizes.Resize128
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -327,7 +327,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 128
                 End Select
-            Case IconSize.FitFromHalf3
+            Case IconSizes.Resize192
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -355,7 +355,7 @@ Partial Public Class Drawing
                     Case Else
                         DI_IconRect.Height = 192
                 End Select
-            Case IconSize.FitFromHalf4
+            Case IconSizes.Resize256
                 If ValueAreaRect.Height > ValueAreaRect.Width Then
                     DI_Hw = ValueAreaRect.Width
                 Else
@@ -558,7 +558,7 @@ Partial Public Class Drawing
         DrawWallPaper(DAT_GridFlameStyle.AreaRect, CKG.DicGrid.WallPaperA, CKG.DicGrid.WallPaperMethodA)
 
         If CKG.DicGrid.Rows > 0 AndAlso CKG.DicGrid.Cols > 0 Then
-            CalculationA.DefaultSetting()
+            CalculationA.CalculateAll()
             MakeDataForCell()
             If forPrint = False Then CKG.FocusingA.CalcFocusForDraw()
             DrawCells()

@@ -449,10 +449,10 @@ Partial Public Class Drawing
                 Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos)
                     Case 1
                         'すべて直接セルに書く場合
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
                     Case 2
                         'すべて直接セルの属性で書く場合
-                        DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), ShadowColorRatioA)
                 End Select
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
             End If
@@ -485,11 +485,11 @@ Partial Public Class Drawing
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                             '下側の罫線はある。
                             '下側のセルも直接編集でセル出力する
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                         Case 2
 
                             '下側の罫線はない
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -505,7 +505,7 @@ Partial Public Class Drawing
                     If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                         DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                     End If
-                    DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                    DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
             End If
@@ -530,10 +530,10 @@ Partial Public Class Drawing
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                             '上側の罫線はある。
                             '上側のセルも直接編集でセル出力する
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
                         Case 2
                             '上側の罫線はない
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos), ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos), ShadowColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -552,10 +552,10 @@ Partial Public Class Drawing
                             Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                                 '上側の罫線はある。
                                 '上側のセルも直接編集でセル出力する
-                                DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
                             Case 2
                                 '上側の罫線はない
-                                DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos + 1), ShadowColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos + 1), ShadowColorRatioA)
                         End Select
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
@@ -566,7 +566,7 @@ Partial Public Class Drawing
                         If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                             DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
                         End If
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
                 End If
@@ -587,9 +587,9 @@ Partial Public Class Drawing
 
                     Select Case OrgMergeAppearance(DF_RowPos + 1, DF_ColPos)
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                         Case 2
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -603,9 +603,9 @@ Partial Public Class Drawing
 
                         Select Case OrgMergeAppearance(DF_RowPos + 1, DF_ColPos + 1)
                             Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                                DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                             Case 2
-                                DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos + 1), BrightColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos + 1), BrightColorRatioA)
                         End Select
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
@@ -616,7 +616,7 @@ Partial Public Class Drawing
                         If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                             DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
                         End If
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
                 End If
@@ -654,9 +654,9 @@ Partial Public Class Drawing
 
                 Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos)
                     Case 1
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
                     Case 2
-                        DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), ShadowColorRatioA)
                 End Select
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
             End If
@@ -683,9 +683,9 @@ Partial Public Class Drawing
 
                     Select Case OrgMergeAppearance(DF_RowPos + 1, DF_ColPos)
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
                         Case 2
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -698,7 +698,7 @@ Partial Public Class Drawing
                     If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                         DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
                     End If
-                    DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
+                    DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
             End If
@@ -719,10 +719,10 @@ Partial Public Class Drawing
 
                     Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos - 1)
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
                             '直接編集で書く
                         Case 2
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos - 1), ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos - 1), ShadowColorRatioA)
 
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
@@ -738,9 +738,9 @@ Partial Public Class Drawing
 
                         Select Case OrgMergeAppearance(DF_RowPos + 1, DF_ColPos - 1)
                             Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                                DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
                             Case 2
-                                DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos - 1), ShadowColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos - 1), ShadowColorRatioA)
                         End Select
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
@@ -751,7 +751,7 @@ Partial Public Class Drawing
                         If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                             DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                         End If
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, BrightColorRatioA)
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
                 End If
@@ -775,9 +775,9 @@ Partial Public Class Drawing
 
                             Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos + 1)
                                 Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                                    DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                                    DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                                 Case 2
-                                    DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
+                                    DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
                             End Select
                             BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                         End If
@@ -790,7 +790,7 @@ Partial Public Class Drawing
                             If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                                 DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                             End If
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.BottomColor, ShadowColorRatioA)
                             BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                         End If
                     End If
@@ -807,10 +807,10 @@ Partial Public Class Drawing
                         Select Case OrgMergeAppearance(DF_RowPos + 1, DF_ColPos + 1)
                             Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                                 If DF_rectStyle.RightWidth Then
-                                    DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                                    DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                                 End If
                             Case 2
-                                DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos + 1), BrightColorRatioA)
+                                DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos + 1), BrightColorRatioA)
                         End Select
                         BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                     End If
@@ -823,7 +823,7 @@ Partial Public Class Drawing
                             If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                                 DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                             End If
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                             BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                         End If
                     Else
@@ -836,7 +836,7 @@ Partial Public Class Drawing
                             If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                                 DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                             End If
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                             BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                         End If
                     End If
@@ -877,9 +877,9 @@ Partial Public Class Drawing
 
                 Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos)
                     Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.LeftColor, ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.LeftColor, ShadowColorRatioA)
                     Case 2
-                        DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), BrightColorRatioA)
                         '左線の影の描画部分
                 End Select
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
@@ -902,10 +902,10 @@ Partial Public Class Drawing
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                             '上側の罫線はある。
                             '上側のセルも直接編集でセル出力する
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, BrightColorRatioA)
                         Case 2
                             '上側の罫線はない
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos), ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos - 1, DF_ColPos), ShadowColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -926,10 +926,10 @@ Partial Public Class Drawing
                     Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
                         '下側の罫線はある。
                         '下側のセルも直接編集でセル出力する
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.RightColor, ShadowColorRatioA)
                     Case 2
                         'オブジェクトの背景色で下の線を引く
-                        DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos + 1, DF_ColPos), BrightColorRatioA)
                 End Select
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
             End If
@@ -966,9 +966,9 @@ Partial Public Class Drawing
 
                 Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos)
                     Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                        DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.TopColor, ShadowColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.TopColor, ShadowColorRatioA)
                     Case 2
-                        DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), BrightColorRatioA)
+                        DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos), BrightColorRatioA)
                 End Select
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
             End If
@@ -988,9 +988,9 @@ Partial Public Class Drawing
 
                     Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos - 1)
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.TopColor, BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.TopColor, BrightColorRatioA)
                         Case 2
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos - 1), ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos - 1), ShadowColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If
@@ -1010,9 +1010,9 @@ Partial Public Class Drawing
 
                     Select Case OrgMergeAppearance(DF_RowPos, DF_ColPos + 1)
                         Case 1   '2：直接編集属性だけ、1：集約するが直接編集を書く、0：直接編集を無視
-                            DF_PenShadow.Color = ColorLightnessChange(DF_rectStyle.TopColor, ShadowColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(DF_rectStyle.TopColor, ShadowColorRatioA)
                         Case 2
-                            DF_PenShadow.Color = ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
+                            DF_PenShadow.Color = CkgKsFunc.ColorLightnessChange(OrgMergeBackColor(DF_RowPos, DF_ColPos + 1), BrightColorRatioA)
                     End Select
                     BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
                 End If

@@ -34,7 +34,7 @@ Partial Public Class Drawing
 
     Private MarginsA As System.Drawing.Printing.Margins = New System.Drawing.Printing.Margins(0, 0, 0, 0)
     Friend PanSpeedA As Integer = 5
-    Private ShadowStyleA As Infrastructure.ShadowStyles = ShadowStyles.Color
+    Private ShadowStyleA As ShadowStyles = ShadowStyles.Color
     Private NeverDrawA As Boolean = False
     Private NeverReDrawA As Boolean = False
     Private VariableScrollA As Boolean = False
@@ -58,7 +58,7 @@ Partial Public Class Drawing
         ScrollIndexA = New ScrollIndex(CKG)
     End Sub
 
-    Friend Sub ScrollBar1_Scroll(ByVal sender As Object, ByRef e As System.Windows.Forms.ScrollEventArgs, ByVal HvForEvents As Infrastructure.HV)
+    Friend Sub ScrollBar1_Scroll(ByVal sender As Object, ByRef e As System.Windows.Forms.ScrollEventArgs, ByVal HvForEvents As HV)
         Dim intLargeDecrementIndex As Integer
 
         ' While one scroll is being handled, any further scroll event is ignored. The flag is
@@ -244,7 +244,7 @@ Partial Public Class Drawing
         Friend Editable As Boolean
         Friend StringFormat As StringFormat
         Friend MergeData As MergeInfo
-        Friend CellType As Infrastructure.CellTypes
+        Friend CellType As CellTypes
         Friend ImeMode As ImeMode
         Friend Value As String
         Friend Data As String
@@ -341,12 +341,12 @@ Friend Class ScrollIndex
     Friend UpdatedHScrollData As Boolean = True
     Private VScrollIndex() As Integer
     Private HScrollIndex() As Integer
-    Private UseScrollIndexA As Infrastructure.ScrollMethods = ScrollMethods.Both
-    Friend Property UseScrollIndex() As Infrastructure.ScrollMethods
+    Private UseScrollIndexA As ScrollMethods = ScrollMethods.Both
+    Friend Property UseScrollIndex() As ScrollMethods
         Get
             Return UseScrollIndexA
         End Get
-        Set(ByVal Value As Infrastructure.ScrollMethods)
+        Set(ByVal Value As ScrollMethods)
             UseScrollIndexA = Value
         End Set
     End Property

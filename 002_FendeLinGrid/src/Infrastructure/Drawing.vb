@@ -730,7 +730,7 @@ Partial Public Class Drawing
         End If
 
         Select Case rectStyle.Appearance
-            Case RectangleEdgeStyle.Out
+            Case GridFrameAppearance.Flat
                 If rectStyle.TopWidth > 0 Then
                     BGraphics.DrawLine(DF_PenTop, DF_TopLinePoints.x1, DF_TopLinePoints.y1, DF_TopLinePoints.x2, DF_TopLinePoints.y2)
                 End If

@@ -660,7 +660,7 @@ Namespace Infrastructure
                 ElseIf row1 < CKG.DicGrid.FixedRows AndAlso col1 >= CKG.DicGrid.FixedCols AndAlso col2 >= CKG.DicGrid.FixedCols Then
                     'クリックされたところが上に固定された行か、列両方が列ヘッダ行内に収まっている。
                     Select Case LineSelectionA
-                        Case SelectionMethods.WithSelectCell, SelectionMethods.WithoutSelectCell
+                        Case SelectionMethods.ByRowByColumn, SelectionMethods.WithSelectAll
                             Select Case FocusingA
                                 Case FocusingMethods.ByRow, FocusingMethods.ByRowAlone
                                     Exit Sub 'フォーカスの対象が行単位の時、ここの処理は行わない
@@ -690,7 +690,7 @@ Namespace Infrastructure
                 ElseIf col1 < CKG.DicGrid.FixedCols AndAlso row1 >= CKG.DicGrid.FixedRows AndAlso row2 >= CKG.DicGrid.FixedRows Then
                     'クリックされたところが左に固定された列かそのヘッダー内であるとき  
                     Select Case LineSelectionA
-                        Case SelectionMethods.WithSelectCell, SelectionMethods.WithoutSelectCell
+                        Case SelectionMethods.ByRowByColumn, SelectionMethods.WithSelectAll
                             Select Case FocusingA
                                 Case FocusingMethods.ByRow, FocusingMethods.ByRange
                                     col1 = LeftEndVisibleCol()
@@ -1685,7 +1685,7 @@ Namespace Infrastructure
                         If ReflectionFontA Then
                             CKG.TextBoxEditer.Font = CKG.DicFont.GetValue(Me.Row, Me.Col, CellKind.Cell)
                         End If
-                        CKG.TextBoxEditer.TextAlign = CKG.DicStringFormat.GetValue(Me.Row, Me.Col, CellKind.Cell).Alignment
+                        CKG.TextBoxEditer.TextAlign = {HorizontalAlignment.Left, HorizontalAlignment.Center, HorizontalAlignment.Right}(CKG.DicStringFormat.GetValue(Me.Row, Me.Col, CellKind.Cell).Alignment)
 
                         If CKG.DicMultiLine.GetValue(Me.Row, Me.Col, CellKind.Cell) Then
                             CKG.TextBoxEditer.ScrollBars = ScrollBars.Vertical
@@ -3857,12 +3857,12 @@ Namespace Infrastructure
                 Select Case e.KeyCode
                     Case Keys.Enter
                         Select Case MovingDirectionOfFocusA
-                            Case MovingDirectionFocus.RightCr, MovingDirectionFocus.RightCrLf, MovingDirectionFocus.RightStay
+                            Case MovingDirectionFocus.RightCr, MovingDirectionFocus.RightCrLf, MovingDirectionFocus.Right
                                 ' While set, any ShowEditer call made during the Enter-driven move
                                 ' does nothing. The flag is cleared right after the move.
                                 IsKillKeyPress = True
                                 MoveCell(Keys.Right)
-                            Case MovingDirectionFocus.DownCr, MovingDirectionFocus.DownCrLf, MovingDirectionFocus.DownStay
+                            Case MovingDirectionFocus.DownCr, MovingDirectionFocus.DownCrLf, MovingDirectionFocus.Down
                                 IsKillKeyPress = True
                                 MoveCell(Keys.Down)
                         End Select

@@ -360,9 +360,9 @@ Public Class KsClipboard
 		Dim rowI, colJ As Int32
 
 		Dim IByte As Byte()
-		Dim ColorA As Drawing.Color
-		Dim IconA As Drawing.Icon
-		Dim ImageA As Drawing.Image
+		Dim ColorA As System.Drawing.Color
+		Dim IconA As System.Drawing.Icon
+		Dim ImageA As System.Drawing.Image
 
 		Dim crypt As New ClassCrypt(CKG)
 		' Each copy gets a new sequence number, so a file from an earlier copy is not restored.
@@ -416,7 +416,7 @@ Public Class KsClipboard
 				' A True flag means no colour, and no ARGB bytes follow. A False flag is followed
 				' by four bytes in A, R, G, B order, which is the argument order Color.FromArgb
 				' reads back.
-				If ColorA = Drawing.Color.Empty Then
+				If ColorA = System.Drawing.Color.Empty Then
 					bw.Write(True)
 				Else
 					bw.Write(False)
@@ -429,7 +429,7 @@ Public Class KsClipboard
 				bw.Write(CKG.KsFunction.NVL(CKG.Cell(rowI, colJ).BackColorGradient, CKG.DefaultCell.BackColorGradient))
 
 				ColorA = CKG.DicForeColor.GetValue(rowI, colJ, CellKind.Cell)
-				If ColorA = Drawing.Color.Empty Then
+				If ColorA = System.Drawing.Color.Empty Then
 					bw.Write(True)
 				Else
 					bw.Write(False)
@@ -632,16 +632,16 @@ Public Class KsClipboard
 					copyD.StringTrimming = br.ReadInt32
 					copyD.BackColorE = br.ReadBoolean
 					If copyD.BackColorE = False Then
-						copyD.BackColor = Drawing.Color.FromArgb(br.ReadByte, br.ReadByte, br.ReadByte, br.ReadByte)
+						copyD.BackColor = System.Drawing.Color.FromArgb(br.ReadByte, br.ReadByte, br.ReadByte, br.ReadByte)
 					Else
-						copyD.BackColor = Drawing.Color.Empty
+						copyD.BackColor = System.Drawing.Color.Empty
 					End If
 					copyD.BackColorGradient = br.ReadInt32
 					copyD.ForeColorE = br.ReadBoolean
 					If copyD.ForeColorE = False Then
-						copyD.ForeColor = Drawing.Color.FromArgb(br.ReadByte, br.ReadByte, br.ReadByte, br.ReadByte)
+						copyD.ForeColor = System.Drawing.Color.FromArgb(br.ReadByte, br.ReadByte, br.ReadByte, br.ReadByte)
 					Else
-						copyD.ForeColor = Drawing.Color.Empty
+						copyD.ForeColor = System.Drawing.Color.Empty
 					End If
 					copyD.WallPaperPosition = br.ReadInt32
 					copyD.WallPaperByteCounts = br.ReadInt32
@@ -820,13 +820,13 @@ Public Class KsClipboard
 		Public StringLineAlignment As Int32
 		Public StringTrimming As Int32
 		Public BackColorE As Boolean
-		Public BackColor As Drawing.Color
+		Public BackColor As System.Drawing.Color
 		Public BackColorGradient As Int32
 		Public ForeColorE As Boolean
-		Public ForeColor As Drawing.Color
+		Public ForeColor As System.Drawing.Color
 		Public WallPaperPosition As Int32
 		Public WallPaperByteCounts As Int32
-		Public WallPaper As Drawing.Image
+		Public WallPaper As System.Drawing.Image
 	End Class
 End Class
 End Namespace

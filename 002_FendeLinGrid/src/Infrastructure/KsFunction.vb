@@ -596,7 +596,7 @@ Namespace Infrastructure
                     If order = SortOrder.Descending Then
 
                         Select Case sortType
-                            Case SortType.Numeric
+                            Case SortType.ByNumber
                                 ' Numeric keys go through CLng, so fractions are rounded and
                                 ' non-numeric values throw.
                                 Do While Not CLng(arrayObj(key, p)) >= CLng(work(key))
@@ -617,7 +617,7 @@ Namespace Infrastructure
                     Else
 
                         Select Case sortType
-                            Case SortType.Numeric
+                            Case SortType.ByNumber
                                 Do While Not CLng(arrayObj(key, p)) <= CLng(work(key))
                                     p = p + 1
                                 Loop
@@ -680,7 +680,7 @@ Namespace Infrastructure
 
             ' The stream is not disposed because a Bitmap built from a stream needs that stream
             ' for its whole lifetime.
-            Return New Drawing.Bitmap(New MemoryStream(ByteArray), False)
+            Return New System.Drawing.Bitmap(New MemoryStream(ByteArray), False)
 
         End Function
 
@@ -689,7 +689,7 @@ Namespace Infrastructure
             Dim f As New MemoryStream()
             ' Always re-encoded as BMP whatever the source format, so the bytes differ from the
             ' source file's.
-            Image.Save(f, Drawing.Imaging.ImageFormat.Bmp)
+            Image.Save(f, System.Drawing.Imaging.ImageFormat.Bmp)
             Return f.ToArray()
 
         End Function

@@ -1065,7 +1065,7 @@ L0:     CKG.Cursor = Cursors.Default
                         ' Paste stays enabled when the clipboard holds text or the grid has its
                         ' own pending cut or copy.
                         If Not CKG.ClipboardA.ContainsText AndAlso _
-                            CKG.FocusingA.CutCopyData.IsCutCopy = CutCopy.None Then
+                            CKG.FocusingA.CutCopyData.IsCutCopy = Focusing.CutCopyRect.CutCopy.none Then
                             CKG.ContextMenuStrip1.Items(CKG.ContextMenuStrip1.Items.Count - 1).Enabled = False
                         End If
                     End If

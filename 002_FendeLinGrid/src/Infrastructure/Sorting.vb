@@ -555,7 +555,7 @@ Namespace Infrastructure
                             memIconRC(0) = 0 : memIconRC(1) = LastSorts(0).Key
                             memIconA = CKG.ValuesA.Icon(0, LastSorts(0).Key)
                             memIconSizeA = CKG.Cell(0, LastSorts(0).Key).IconSize
-                            CKG.DicIconSize.Edit(0, LastSorts(0).Key, CellKind.Cell, IconSizes.x16)
+                            CKG.DicIconSize.Edit(0, LastSorts(0).Key, CellKind.Cell, IconSizes.Fix16)
                             If LastSorts(0).SortOrder = SortOrder.Ascending Then
                                 CKG.ValuesA.Icon(0, LastSorts(0).Key) = My.Resources.ARWUP
                             Else
@@ -609,7 +609,7 @@ Namespace Infrastructure
                             Else
                                 CKG.ValuesA.Icon(LastSorts(0).Key, 0) = My.Resources.ARWR
                             End If
-                            CKG.DicIconSize.Edit(LastSorts(0).Key, 0, CellKind.Cell, IconSizes.x16)
+                            CKG.DicIconSize.Edit(LastSorts(0).Key, 0, CellKind.Cell, IconSizes.Fix16)
                             Sort(LastSorts(0).Key, LastSorts(0).SortOrder, SortTypeByMouseA, LastSorts(1).Key, LastSorts(1).SortOrder, SortTypeByMouseA, LastSorts(2).Key, LastSorts(2).SortOrder, SortTypeByMouseA, HV.Horizontal)
                             LastSortHV = HVLastSort.Horizontal
                         Else

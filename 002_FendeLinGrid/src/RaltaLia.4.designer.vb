@@ -1,4 +1,0 @@
-Partial Public Class RaltaLia
-    Inherits System.Windows.Forms.UserControl
-
-End Class
