@@ -121,10 +121,7 @@ namespace FendeLin.KsUpdate
                                       MessageBoxButtons.OKCancel,
                                       MessageBoxIcon.Information) == System.Windows.Forms.DialogResult.OK)
                 {
-                   var psi = new ProcessStartInfo();
-                    psi.FileName = UpdateFileUrl + ".html";
-                    psi.UseShellExecute = true;
-                    Process.Start(psi);
+                    KsFunc.WebBrowsing(UpdateFileUrl + ".html");
                 }
 
                 Close();

@@ -21,7 +21,7 @@ static class Program
 		//------------------------------
 		// 高DPIモードの設定
 		//------------------------------
-		Application.SetHighDpiMode(HighDpiMode.Unaware);
+		Application.SetHighDpiMode(HighDpiMode.DpiUnaware);
 
 		//------------------------------
 		// ユーザーインターフェイスの視覚効果をシステムで設定されているスタイルに設定
