@@ -1,11 +1,10 @@
-using SolsaZa.Properties;
+using FendeLin.Properties;
 using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
-using Microsoft.Win32;
 
 namespace FendeLin
 {
@@ -367,41 +366,12 @@ namespace FendeLin
             g.Dispose();
             return sizef;
         }
-        //ライトテーマとダークテーマを使用しているかどうか
-        //0=Dark=Good, 1=Light
-        private static int GetAppsUseLightTheme()
-        {
-            int v;
-            // DirectorySeparatorChar is a backslash on Windows, which is the registry path
-            // separator.
-            string regSubKey =
-                $@"Software{Path.DirectorySeparatorChar}Microsoft{Path.DirectorySeparatorChar}Windows{Path.DirectorySeparatorChar}CurrentVersion{Path.DirectorySeparatorChar}Themes{Path.DirectorySeparatorChar}Personalize";
-            string name = @"AppsUseLightTheme";
-
-            try
-            {
-                RegistryKey? rKey;
-                rKey = Registry.CurrentUser.OpenSubKey(regSubKey);
-
-#pragma warning disable CS8600 // Null リテラルまたは Null の可能性のある値を Null 非許容型に変換しています。
-                v = (int)rKey.GetValue(name);
-#pragma warning restore CS8600 // Null リテラルまたは Null の可能性のある値を Null 非許容型に変換しています。
-                rKey.Close();
-            }
-            catch (System.NullReferenceException)
-            {
-                return -1;
-            }
-            return v;
-
-        }
-
         private void SetTheme()
         {
             enumAppsTheme theme;
             // Any value other than 0, including -1 for a missing value, falls back to the light
             // theme.
-            switch (GetAppsUseLightTheme())
+            switch (KsFunc.GetAppsUseLightTheme())
             {
                 case 0:
                     theme = enumAppsTheme.Dark;

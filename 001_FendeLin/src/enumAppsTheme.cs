@@ -1,0 +1,8 @@
+namespace FendeLin
+{
+    public enum enumAppsTheme
+    {
+        Dark,
+        Light
+    }
+}
