@@ -38,7 +38,7 @@ Partial Public Class RaltaLia
     Friend KsgOperationA As Infrastructure.KfgOperation
     Friend DeleteRatio As Integer
 
-    Friend CompoundArrayNothing() As Single
+    Friend CompoundArrayNothing() As Single = {0.0F, 1.0F}
     Friend DicGrid As Infrastructure.DictGrid
     Friend DicMerge As Infrastructure.DictMerge
     Friend DicValue As Infrastructure.DictValue
