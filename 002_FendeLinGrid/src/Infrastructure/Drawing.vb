@@ -600,7 +600,7 @@ Partial Public Class Drawing
     End Sub
     ''' <summary>
     ''' Draws the grid's outer border around rectStyle.AreaRect onto BGraphics. A side whose width
-    ''' is zero or less is skipped. The Out appearance draws the borders flush against the area.
+    ''' is zero or less is skipped. The Flat appearance draws the borders flush against the area.
     ''' Every other appearance moves each border one pixel outward and fills the gap with a
     ''' one-pixel ring of shading. rectStyle is only read here.
     ''' </summary>
