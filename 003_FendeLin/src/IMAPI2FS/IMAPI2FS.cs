@@ -139,3 +139,35 @@ public interface IFileSystemImage
     [DispId(15)]
     IFileSystemImageResult CreateResultImage();
 }
+
+/// <summary>
+/// Nothing of the item itself is called; IFsiDirectoryItem's reserved slots cover its members.
+/// </summary>
+[ComImport]
+[Guid("2C941FD9-975B-59BE-A960-9A2A262853A5")]
+[TypeIdentifier]
+public interface IFsiItem
+{
+}
+
+/// <summary>
+/// The image data; read it through System.Runtime.InteropServices.ComTypes.IStream.
+/// </summary>
+[ComImport]
+[Guid("0000000C-0000-0000-C000-000000000046")]
+[InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+[TypeIdentifier]
+public interface FsiStream
+{
+}
+
+/// <summary>
+/// Created by the ProgId "IMAPI2FS.MsftFileSystemImage"; its identity is that of IFileSystemImage.
+/// </summary>
+[ComImport]
+[Guid("2C941FE1-975B-59BE-A960-9A2A262853A5")]
+[CoClass(typeof(object))]
+[TypeIdentifier]
+public interface MsftFileSystemImage : IFileSystemImage
+{
+}

@@ -168,6 +168,18 @@ namespace FendeLin.TeldaZo
             }
         }
 
+        internal string UpdateInfUrl
+        {
+            get
+            {
+                return GetEnv("Env01", "UpdateInfUrl", "https://www.softhouse.example/soft/teldazo/update_inf.xml");
+            }
+            set
+            {
+                SetEnv(value, "Env01", "UpdateInfUrl", true);
+            }
+        }
+
         internal bool WithBase64
         {
             get

@@ -137,17 +137,17 @@ internal partial class FormMain : Form
         raltaLia1.Height = 20 * 5 + 1;
 
         // If it's too small, it blinks. (Inconvenient when controlling)
-        raltaLia1.User.Scrolling = FendeLin.Grid.ScrollMethods.MouseClick;
-        raltaLia1.User.EnterEditableMethod = FendeLin.Grid.EnterEditableMethods.ByDblClick;
+        raltaLia1.User.Scrolling = FendeLin.Grid.ScrollMethods.Vertical;
+        raltaLia1.User.EnterEditableMethod = FendeLin.Grid.EnterEditableMethods.EnterEditableByDoubleClick;
         raltaLia1.User.UseContextMenu = false;
         raltaLia1.Mouse.ScrollBarTipVisible = false;
         raltaLia1.Mouse.SizeAdjusterTipVisible = false;
-        raltaLia1.Focusing.MovingDirectionOfFocus = FendeLin.Grid.MovingDirectionFocus.NonFocusable;
+        raltaLia1.Focusing.MovingDirectionOfFocus = FendeLin.Grid.MovingDirectionFocus.none;
 
         raltaLia1.DefaultCell.Height = 24;
-        raltaLia1.DefaultCell.Resizing = FendeLin.Grid.ResizingMethods.HeightResizable;
+        raltaLia1.DefaultCell.Resizing = FendeLin.Grid.ResizingMethods.Rows;
         raltaLia1.DefaultCell.CanFocus = false;
-        raltaLia1.DefaultCell.TextStyle.Alignment = FendeLin.Grid.StringAlignmentHV.LeftTop;
+        raltaLia1.DefaultCell.TextStyle.Alignment = FendeLin.Grid.StringAlignmentHV.NearNear;
         raltaLia1.DefaultCell.TextStyle.StringTrimming = StringTrimming.EllipsisPath;
         raltaLia1.DefaultCell.MultiLine = false;
         raltaLia1.DefaultCell.TextStyle.FontSize = 12;
@@ -1199,7 +1199,7 @@ internal partial class FormMain : Form
         foreach (string s0 in arreyValues)
         {
             raltaLia1.Rows++;
-            raltaLia1.Values.set_Value(raltaLia1.Rows - 1, 0, s0);
+            raltaLia1.Values[raltaLia1.Rows - 1, 0] = s0;
         }
 
         raltaLia1.Draw();
