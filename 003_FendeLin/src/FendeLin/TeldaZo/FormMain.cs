@@ -118,13 +118,14 @@ internal partial class FormMain : Form
         // they are processed at once.
         if (StrArgs != null && RaltaLiaAddDataFromArrey(StrArgs))
         {
+            // As after a drop, the label gives way to the grid so its rows show their progress.
+            labelFolder.Visible = false;
             if (ClassTeldaZo.C_Ks102.IsDirectCreate) // Make a Iso. (The message is also displayed.)
             {
                 MakeByDragDrop();
             }
             else
             {
-                labelFolder.Visible = false;
                 raltaLia1.AllowDrop = true;
             }
         }
