@@ -124,7 +124,9 @@ namespace FendeLin
             // Every button takes Cancel's size, measured in the current language. Only a UI
             // culture name of exactly "ja" selects the Japanese labels.
             sizef = MeasureString(button3, culture == "ja" ? "キャンセル" : "Cancel", button3.Font);
-            sizef.Height = (int)(sizef.Height * 1.15); //系数は文字サイズの変更に応じて変更しました。必要が無ければ「*1.15」を削除してください。
+            // The 8 covers the 4-pixel border inset on each side: Mono draws a button caption only
+            // when a whole line fits inside it.
+            sizef.Height = (int)(sizef.Height * 1.15) + 8; //系数は文字サイズの変更に応じて変更しました。必要が無ければ「*1.15」を削除してください。
             sizef.Width = sizef.Width + 30;
             button3.Size = Size.Ceiling(sizef);
 
