@@ -289,8 +289,9 @@ Public Class KsClipboard
 	Private Function GetText() As String
 		Dim rslt As String = String.Empty
 		Dim iData As IDataObject = Clipboard.GetDataObject()   '  Visual Basic originated
-		' Returns an empty string when no text format is present.
-		If iData.GetDataPresent(DataFormats.Text) Then '  String 型で取得できるか
+		' Returns an empty string when no text format is present, or no data object at all (Mono's
+		' empty clipboard).
+		If iData IsNot Nothing AndAlso iData.GetDataPresent(DataFormats.Text) Then '  String 型で取得できるか
 			rslt = iData.GetData(DataFormats.Text).ToString()
 		Else
 			rslt = String.Empty
