@@ -8,118 +8,117 @@ Partial Public Class RaltaLia
 
 #Region "EDITER_COMMON_EVENTS"
     ''' <summary>
-    ''' These check box handlers have no Handles clause, so they run only once attached with
-    ''' AddHandler. Each one passes the event on as the matching Editer_ event, tagged with
+    ''' The check box handlers are bound with Handles. Each one passes the event on as the matching Editer_ event, tagged with
     ''' CellTypes.CheckBox so a single subscriber can tell which editor raised it.
     ''' </summary>
-    Private Sub CheckBoxEditer_ContextMenuStripChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_ContextMenuStripChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.ContextMenuStripChanged
         RaiseEvent Editer_ContextMenuStripChanged(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_Disposed(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_Disposed(sender As Object, e As EventArgs) Handles CheckBoxEditer.Disposed
         RaiseEvent Editer_Disposed(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_DragDrop(sender As Object, e As DragEventArgs)
+    Private Sub CheckBoxEditer_DragDrop(sender As Object, e As DragEventArgs) Handles CheckBoxEditer.DragDrop
         RaiseEvent Editer_DragDrop(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_DragEnter(sender As Object, e As DragEventArgs)
+    Private Sub CheckBoxEditer_DragEnter(sender As Object, e As DragEventArgs) Handles CheckBoxEditer.DragEnter
         RaiseEvent Editer_DragEnter(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_DragLeave(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_DragLeave(sender As Object, e As EventArgs) Handles CheckBoxEditer.DragLeave
         RaiseEvent Editer_DragLeave(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_DragOver(sender As Object, e As DragEventArgs)
+    Private Sub CheckBoxEditer_DragOver(sender As Object, e As DragEventArgs) Handles CheckBoxEditer.DragOver
         RaiseEvent Editer_DragOver(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_Enter(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_Enter(sender As Object, e As EventArgs) Handles CheckBoxEditer.Enter
         RaiseEvent Editer_Enter(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_FontChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_FontChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.FontChanged
         RaiseEvent Editer_FontChanged(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_ForeColorChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_ForeColorChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.ForeColorChanged
         RaiseEvent Editer_ForeColorChanged(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_GiveFeedback(sender As Object, e As GiveFeedbackEventArgs)
+    Private Sub CheckBoxEditer_GiveFeedback(sender As Object, e As GiveFeedbackEventArgs) Handles CheckBoxEditer.GiveFeedback
         RaiseEvent Editer_GiveFeedback(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_GotFocus(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_GotFocus(sender As Object, e As EventArgs) Handles CheckBoxEditer.GotFocus
         RaiseEvent Editer_GotFocus(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_HelpRequested(sender As Object, e As HelpEventArgs)
+    Private Sub CheckBoxEditer_HelpRequested(sender As Object, e As HelpEventArgs) Handles CheckBoxEditer.HelpRequested
         RaiseEvent Editer_HelpRequested(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub CheckBoxEditer_KeyDown(sender As Object, e As KeyEventArgs) Handles CheckBoxEditer.KeyDown
         ' FocusingA gets KeyDown before subscribers, so they see e after FocusingA is done with
         ' it.
         FocusingA.KeyDown(sender, e)
         RaiseEvent Editer_KeyDown(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub CheckBoxEditer_KeyPress(sender As Object, e As KeyPressEventArgs) Handles CheckBoxEditer.KeyPress
         ' Subscribers see KeyPress before FocusingA does, which is the reverse of KeyDown and
         ' KeyUp here.
         RaiseEvent Editer_KeyPress(sender, e, CellTypes.CheckBox)
         FocusingA.KeyPress(sender, e)
     End Sub
-    Private Sub CheckBoxEditer_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub CheckBoxEditer_KeyUp(sender As Object, e As KeyEventArgs) Handles CheckBoxEditer.KeyUp
         FocusingA.KeyUp(sender, e)
         RaiseEvent Editer_KeyUp(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_Leave(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_Leave(sender As Object, e As EventArgs) Handles CheckBoxEditer.Leave
         RaiseEvent Editer_Leave(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_LostFocus(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_LostFocus(sender As Object, e As EventArgs) Handles CheckBoxEditer.LostFocus
         RaiseEvent Editer_LostFocus(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseCaptureChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_MouseCaptureChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.MouseCaptureChanged
         RaiseEvent Editer_MouseCaptureChanged(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseClick(sender As Object, e As MouseEventArgs)
+    Private Sub CheckBoxEditer_MouseClick(sender As Object, e As MouseEventArgs) Handles CheckBoxEditer.MouseClick
         RaiseEvent Editer_MouseClick(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub CheckBoxEditer_MouseDown(sender As Object, e As MouseEventArgs) Handles CheckBoxEditer.MouseDown
         RaiseEvent Editer_MouseDown(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseEnter(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_MouseEnter(sender As Object, e As EventArgs) Handles CheckBoxEditer.MouseEnter
         RaiseEvent Editer_MouseEnter(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseHover(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_MouseHover(sender As Object, e As EventArgs) Handles CheckBoxEditer.MouseHover
         RaiseEvent Editer_MouseHover(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseLeave(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_MouseLeave(sender As Object, e As EventArgs) Handles CheckBoxEditer.MouseLeave
         RaiseEvent Editer_MouseLeave(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseMove(sender As Object, e As MouseEventArgs)
+    Private Sub CheckBoxEditer_MouseMove(sender As Object, e As MouseEventArgs) Handles CheckBoxEditer.MouseMove
         RaiseEvent Editer_MouseMove(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub CheckBoxEditer_MouseUp(sender As Object, e As MouseEventArgs) Handles CheckBoxEditer.MouseUp
         RaiseEvent Editer_MouseUp(sender, e, CellTypes.CheckBox)
 
     End Sub
-    Private Sub CheckBoxEditer_MouseWheel(sender As Object, e As MouseEventArgs)
+    Private Sub CheckBoxEditer_MouseWheel(sender As Object, e As MouseEventArgs) Handles CheckBoxEditer.MouseWheel
         ' This is the grid's own two-argument OnMouseWheel, and it runs before subscribers see the
         ' wheel event.
         OnMouseWheel(sender, e)
         RaiseEvent Editer_MouseWheel(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs)
+    Private Sub CheckBoxEditer_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles CheckBoxEditer.PreviewKeyDown
         RaiseEvent Editer_PreviewKeyDown(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_QueryAccessibilityHelp(sender As Object, e As QueryAccessibilityHelpEventArgs)
+    Private Sub CheckBoxEditer_QueryAccessibilityHelp(sender As Object, e As QueryAccessibilityHelpEventArgs) Handles CheckBoxEditer.QueryAccessibilityHelp
         RaiseEvent Editer_QueryAccessibilityHelp(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_QueryContinueDrag(sender As Object, e As QueryContinueDragEventArgs)
+    Private Sub CheckBoxEditer_QueryContinueDrag(sender As Object, e As QueryContinueDragEventArgs) Handles CheckBoxEditer.QueryContinueDrag
         RaiseEvent Editer_QueryContinueDrag(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_TextChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_TextChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.TextChanged
         RaiseEvent Editer_TextChanged(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_Validated(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_Validated(sender As Object, e As EventArgs) Handles CheckBoxEditer.Validated
         RaiseEvent Editer_Validated(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub CheckBoxEditer_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles CheckBoxEditer.Validating
         RaiseEvent Editer_Validating(sender, e, CellTypes.CheckBox)
     End Sub
-    Private Sub CheckBoxEditer_VisibleChanged(sender As Object, e As EventArgs)
+    Private Sub CheckBoxEditer_VisibleChanged(sender As Object, e As EventArgs) Handles CheckBoxEditer.VisibleChanged
         RaiseEvent Editer_VisibleChanged(sender, e, CellTypes.CheckBox)
     End Sub
     ''' <summary>

@@ -73,19 +73,19 @@ Partial Public Class RaltaLia
 #End Region
 
 #Region "CellToolTip"
-    Private Sub OnCellToolTip_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCellToolTip_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LabelToolTip.Click
         ' The tooltip is hidden before the host is told of the click, so host handlers find it
         ' already closed.
         CellToolTipA.Hide()
         RaiseEvent CellToolTip_Click(sender, e)
     End Sub
-    Private Sub OnCellToolTip_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCellToolTip_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles LabelToolTip.GotFocus
         RaiseEvent CellToolTip_GotFocus(sender, e)
     End Sub
-    Private Sub OnCellToolTip_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCellToolTip_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles LabelToolTip.LostFocus
         RaiseEvent CellToolTip_LostFocus(sender, e)
     End Sub
-    Private Sub OnCellToolTip_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCellToolTip_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles LabelToolTip.VisibleChanged
         CellToolTipA.CellToolTip_VisibleChanged()
         RaiseEvent CellToolTip_VisibleChanged(sender, e)
     End Sub

@@ -370,21 +370,20 @@ Partial Public Class RaltaLia
 
     'CheckBoxEditer イベント
     'BackColorChanged
-    Private Sub CheckBoxEditer_BackColorChanged(sender As Object, e As System.EventArgs)
-        ' These CheckBoxEditer handlers have no Handles clause, so they run only when attached
-        ' with AddHandler. Each always reports CellTypes.CheckBox without checking any style.
+    Private Sub CheckBoxEditer_BackColorChanged(sender As Object, e As System.EventArgs) Handles CheckBoxEditer.BackColorChanged
+        ' Each CheckBoxEditer handler always reports CellTypes.CheckBox without checking any style.
         RaiseEvent Editer_BackColorChanged(sender, e, CellTypes.CheckBox)
     End Sub
     'CheckedChanged
-    Private Sub CheckBoxEditer_CheckedChanged(sender As Object, e As System.EventArgs)
+    Private Sub CheckBoxEditer_CheckedChanged(sender As Object, e As System.EventArgs) Handles CheckBoxEditer.CheckedChanged
         RaiseEvent Editer_CheckedChanged(sender, e, CellTypes.CheckBox)
     End Sub
     'CheckStateChanged
-    Private Sub CheckBoxEditer_CheckStateChanged(sender As Object, e As System.EventArgs)
+    Private Sub CheckBoxEditer_CheckStateChanged(sender As Object, e As System.EventArgs) Handles CheckBoxEditer.CheckStateChanged
         RaiseEvent Editer_CheckStateChanged(sender, e, CellTypes.CheckBox)
     End Sub
     'Click
-    Private Sub CheckBoxEditer_Click(sender As Object, e As System.EventArgs)
+    Private Sub CheckBoxEditer_Click(sender As Object, e As System.EventArgs) Handles CheckBoxEditer.Click
         RaiseEvent Editer_Click(sender, e, CellTypes.CheckBox)
     End Sub
 
