@@ -1554,10 +1554,15 @@ Namespace Infrastructure
 
             Dim PositionInfoA As PositionInfo
             ' This is the focus main cell even when CalcFocusArea is called for the cut/copy
-            ' range.
-            PositionInfoA = CKG.KsFunction.PosFromIndex(MainRowIndexA, MainColIndexA)
-            MainRowPosC = PositionInfoA.RowPos
-            MainColPosC = PositionInfoA.ColPos
+            ' range. With no focus (-1) while the cut/copy frame is drawn there is none to place.
+            If MainRowIndexA = -1 Then
+                MainRowPosC = -1
+                MainColPosC = -1
+            Else
+                PositionInfoA = CKG.KsFunction.PosFromIndex(MainRowIndexA, MainColIndexA)
+                MainRowPosC = PositionInfoA.RowPos
+                MainColPosC = PositionInfoA.ColPos
+            End If
 
             Dim FocusTopLeftPosA As PositionInfo
             Dim FocusBottomRightPosA As PositionInfo
