@@ -425,7 +425,7 @@ namespace FendeLin.TeldaZo
             sb.Clear();
             sb.Append(ClassTeldaZo.EnvPath());
             sb.Append(Path.DirectorySeparatorChar);
-            sb.Append("TeldaZo_dll_");
+            sb.Append(ClassTeldaZo.C_KsLog.LogFileName + "_"); // the name KsLog writes them with
             sb.Append(DateTime.Now.ToString("yyyyMM"));
             sb.Append(".log");
             files[0] = sb.ToString();
@@ -433,7 +433,7 @@ namespace FendeLin.TeldaZo
             sb.Clear();
             sb.Append(ClassTeldaZo.EnvPath());
             sb.Append(Path.DirectorySeparatorChar);
-            sb.Append("TeldaZo_dll_");
+            sb.Append(ClassTeldaZo.C_KsLog.LogFileName + "_"); // the name KsLog writes them with
             // TheLastDayOfLastMonth is used instead of subtracting one from the month. In January
             // this gives December of the year before.
             sb.Append(KsFunc.TheLastDayOfLastMonth(DateTime.Now).ToString("yyyyMM"));
