@@ -33,6 +33,7 @@ Public Class Mouse
         Private WCOriginData, ChangedData As SaCell
         Private NewMousePointA As Point
         Private TipData As Integer
+        ' A copy taken at Start: redraws during the drag rewrite the drawing's own array.
         Private DAT_ArrayAC As Drawing.RCDat()
         Private DrawWithResizingA As Boolean
         Public Property DrawWithResizing() As Boolean
@@ -113,10 +114,10 @@ Public Class Mouse
                     Select Case CKG.Cursor
                         Case Cursors.HSplit
                             Split = HV.Horizontal
-                            DAT_ArrayAC = CKG.DrawingA.DAT_ArrayRow
+                            DAT_ArrayAC = CType(CKG.DrawingA.DAT_ArrayRow.Clone(), Drawing.RCDat())
                         Case Cursors.VSplit
                             Split = HV.Vertical
-                            DAT_ArrayAC = CKG.DrawingA.DAT_ArrayCol
+                            DAT_ArrayAC = CType(CKG.DrawingA.DAT_ArrayCol.Clone(), Drawing.RCDat())
                     End Select
                     WCOriginData.OnFlameLine = CMouse.OnFlameLineA
                     WCOriginData.MousePoint = CMouse.PointA
