@@ -50,7 +50,7 @@ Public Class ExampleForm
         EventLabel.Text = text
     End Sub
     Private Sub PreviewButton_Click(sender As Object, e As EventArgs) Handles PreviewButton.Click
-        Using d As New PrintPreviewDialog With {.Document = Grid.Printing.PrintDocument}
+        Using d As New PrintPreviewDialog With {.Document = Grid.Printing.PrintDocument, .ClientSize = New Size(700, 500)}
             d.ShowDialog(Me)
         End Using
     End Sub
@@ -71,6 +71,9 @@ Public Class ExampleForm
     End Sub
     Private Sub Grid_CellToolTip_VisibleChanged(sender As Object, e As EventArgs) Handles Grid.CellToolTip_VisibleChanged
         Note($"CellToolTip_VisibleChanged {CType(sender, Control).Visible}")
+    End Sub
+    Private Sub Grid_CellToolTip_Click(sender As Object, e As EventArgs) Handles Grid.CellToolTip_Click
+        Note("CellToolTip_Click")
     End Sub
     Private Sub Grid_ContextMenuStrip_Click(sender As Object, e As ContextMenuStripClickEventArgs) Handles Grid.ContextMenuStrip_Click
         Note($"ContextMenuStrip_Click {CType(sender, ToolStripItem).Name} {e.Row1},{e.Col1}")
