@@ -647,6 +647,12 @@ Public Class DictGrid
         If (bitFlg And CKG.DicMultiLine.BitFlg) Then
             CKG.DicMultiLine.DelByDicIndex(key)
         End If
+        If (bitFlg And CKG.DicCanFocus.BitFlg) Then
+            CKG.DicCanFocus.DelByDicIndex(key)
+        End If
+        If (bitFlg And CKG.DicWallPaperMethod.BitFlg) Then
+            CKG.DicWallPaperMethod.DelByDicIndex(key)
+        End If
 
     End Sub
 

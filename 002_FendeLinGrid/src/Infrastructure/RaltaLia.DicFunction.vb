@@ -73,6 +73,7 @@ Namespace Infrastructure
             CKG.DicImeMode.Add(firstIndex, count, cellTypeA)
             CKG.DicValCellToolTip.Add(firstIndex, count, cellTypeA)
             CKG.DicMultiLine.Add(firstIndex, count, cellTypeA)
+            CKG.DicCanFocus.Add(firstIndex, count, cellTypeA)
 
             ma.NewMerge()
         End Sub
@@ -125,6 +126,7 @@ Namespace Infrastructure
             CKG.DicValCellToolTip.Remove(firstIndex, lastIndex, cellTypeA)
 
             CKG.DicMultiLine.Remove(firstIndex, lastIndex, cellTypeA)
+            CKG.DicCanFocus.Remove(firstIndex, lastIndex, cellTypeA)
 
             Select Case cellTypeA
                 Case CellKind.Row

@@ -1,0 +1,93 @@
+Imports FendeLin.Grid
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class DataTests
+    Private Shared Function NewGrid(rows As Integer, cols As Integer) As RaltaLia
+        Dim f As New Form With {.Width = 500, .Height = 400}
+        Dim g As New RaltaLia With {.Dock = DockStyle.Fill}
+        f.Controls.Add(g)
+        f.Show()
+        g.Rows = rows
+        g.Cols = cols
+        Return g
+    End Function
+
+    <Fact>
+    Public Sub Values()
+        Dim g = NewGrid(4, 3), v = g.Values
+        v(1, 1) = 5
+        v.ValueString(1, 2) = "x"
+        v.Data(1, 1) = "d" : v.Comment(1, 1) = "c" : v.CellToolTip(1, 1) = "t" : v.Expression(2, 2) = "1+1"
+        v.Icon(1, 1) = SystemIcons.Information
+        v.CopyTo(1, 1, 3, 0, True, True, False, True, True, True)
+        Assert.Equal({"5", "c", "d", "t"}, {v(3, 0), v.Comment(3, 0), v.Data(3, 0), v.CellToolTip(3, 0)})
+        Assert.NotNull(v.Icon(3, 0))
+        Assert.True(v.ContainsValue("x"))
+        v.DeleteValue(1, 0, 3, 2, True) : v.DeleteComment(3, 0, True) : v.DeleteData(3, 0) : v.DeleteIcon(3, 0, True) : v.DeleteCellToolTip(3, 0) : v.DeleteExpression(2, 2)
+        Assert.False(v.ContainsValue("x"))
+        Assert.Equal({"", "", "", "", ""}, {v(3, 0), v.Comment(3, 0), v.Data(3, 0), v.CellToolTip(3, 0), v.Expression(2, 2)})
+        Assert.Null(v.Icon(3, 0))
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub RowsAndColumnsMoveTheirCells()
+        Dim g = NewGrid(5, 4)
+        g.Values(3, 2) = "a" : g.Cell(3, 2).CanFocus = False : g.Cell(3, 2).WallPaperPosition = WallPaperPositions.Tile : g.Cell(3, 2).BackColor = Color.Red
+        g(1).Add(2)
+        Assert.Equal(7, g.Rows)
+        Assert.Equal("a", g.Values(5, 2))
+        Assert.False(g.Cell(5, 2).CanFocus)
+        Assert.Equal(WallPaperPositions.Tile, g.Cell(5, 2).WallPaperPosition)
+        g.Col(0).Remove()
+        g(0, 1).Remove()
+        Assert.Equal({5, 3}, {g.Rows, g.Cols})
+        Assert.Equal("a", g.Values(3, 1))
+        Assert.False(g.Cell(3, 1).CanFocus)
+        Assert.Equal(Color.Red, g.Cell(3, 1).BackColor)
+        g(2).Height = 40 : g.Col(1).Width = 90 : g(1).Visible = False
+        Assert.Equal({40, 90}, {g(2).Height, g.Col(1).Width})
+        Assert.False(g(1).Visible)
+        g.DefaultCell.BackColor = Color.Blue
+        Assert.Equal(Color.Blue, g.Cell(0, 0).BackColor)
+        ' Trimming the grid drops every per-cell entry of the removed cells.
+        g.Rows = 3 : g.Rows = 5
+        Assert.True(g.Cell(3, 1).CanFocus)
+        Assert.NotEqual(WallPaperPositions.Tile, g.Cell(3, 1).WallPaperPosition)
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub MergeIsDrawnAsOneCell()
+        Dim g = NewGrid(5, 5), r2 = 0, c2 = 0
+        g.Cell(1, 1).MergeRight = 2
+        g.Cell(1, 1).MergeDown = 1
+        g.Functions.GetMergeEndCell(1, 1, r2, c2)
+        Assert.Equal({2, 3}, {r2, c2})
+        g.Printing.DrawForGraphics(g.CreateGraphics)
+        Assert.Equal(g.Cell(1, 1).FlameRect.Right, g.Cell(1, 3).FlameRect.Right)
+        Assert.Throws(Of ArgumentException)(Sub() g.Cell(2, 2).MergeRight = 1)
+        g.Cell(1, 1).MergeOpen()
+        g.Functions.GetMergeEndCell(1, 1, r2, c2)
+        Assert.Equal({1, 1}, {r2, c2})
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SortByNumberAndTextWithEvents()
+        Dim g = NewGrid(5, 2), log As New List(Of String)
+        g.FixedRows = 1
+        g.Values.FromArray({{"h", "k"}, {"10", "b"}, {"9", "a"}, {"x", "c"}, {"", "d"}})
+        g.FixedRows = 1
+        AddHandler g.BeforeSort, Sub(s, e) log.Add("before")
+        AddHandler g.AfterSort, Sub(s, e) log.Add("after")
+        g.Sorting.VerticalSort(0, SortOrder.Ascending, SortType.ByNumber)
+        Assert.Equal("h,,9,10,x", String.Join(",", Enumerable.Range(0, 5).Select(Function(r) g.Values.ValueString(r, 0))))
+        g.Sorting.VerticalSort(1, SortOrder.Descending, SortType.ByString)
+        Assert.Equal("k,d,c,b,a", String.Join(",", Enumerable.Range(0, 5).Select(Function(r) g.Values.ValueString(r, 1))))
+        g.FixedRows = 0 : g.FixedCols = 1
+        g.Sorting.HorizontalSort(0, SortOrder.Descending, SortType.ByString)
+        Assert.Equal({"before", "after", "before", "after", "before", "after"}, log)
+        g.FindForm.Dispose()
+    End Sub
+End Class
