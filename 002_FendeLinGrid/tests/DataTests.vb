@@ -90,4 +90,66 @@ Public Class DataTests
         Assert.Equal({"before", "after", "before", "after", "before", "after"}, log)
         g.FindForm.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub ClipboardBetweenGridsAndFromText()
+        Dim a = NewGrid(3, 3), b = NewGrid(3, 3)
+        a.Values(0, 0) = "p" : a.Values(0, 1) = "q" : a.Values.Comment(0, 0) = "note"
+        a.Focusing.Copy(0, 0, 0, 1)
+        b.Focusing.Paste(1, 1)
+        Assert.Equal({"p", "q"}, {b.Values(1, 1), b.Values(1, 2)})
+        a.Focusing.Cut(0, 0, 0, 1)
+        a.Focusing.Paste(2, 0)
+        Assert.Equal({"", "p", "q", "note"}, {a.Values(0, 0), a.Values(2, 0), a.Values(2, 1), a.Values.Comment(2, 0)})
+        Clipboard.SetText("1" & vbTab & "2" & vbCrLf & "3" & vbTab & "4" & vbCrLf)
+        b.Values.FromClipBoard(0, 0, False, True, False)
+        Assert.Equal("1,2;3,4", b.Values.ToCSV(0, 0, 1, 1, ",").Replace(vbCrLf, ";"))
+        b.Values.ToClipboard(0, 0, 1, 0)
+        Assert.Equal("1" & vbCrLf & "3" & vbCrLf, Clipboard.GetText())
+        a.FindForm.Dispose() : b.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub FormulasAreRecalculated()
+        Dim g = NewGrid(4, 3), v = g.Values
+        v(0, 0) = 2 : v(1, 0) = 4 : v(2, 0) = 6
+        v.Expression(0, 1) = "(cell(0,0)+1)*3-2^2/4 mod 5"
+        v.Expression(1, 1) = "sum(0,0,2,0)+max(0,0,2,0)-min(0,0,2,0)"
+        v.Expression(2, 1) = "average(0,0,2,0)*stdiv(0,0,2,0)+count(0,0,3,0)+sqrt(abs(-16))+pow(2,3)"
+        g.Draw()
+        Assert.Equal({"8", "16", "23"}, {v(0, 1), v(1, 1), v(2, 1)})
+        v(0, 0) = 5
+        g.Draw()
+        Assert.Equal({"17", "17"}, {v(0, 1), v(1, 1)})
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub WrongFormulaRaisesTheGridError()
+        Dim g = NewGrid(3, 2), v = g.Values, rm As New Resources.ResourceManager("FendeLin.Grid.RaltaLia", GetType(RaltaLia).Assembly)
+        v.Expression(0, 0) = "nosuch(1)"
+        Dim ex = Assert.Throws(Of InvalidAccessException)(Sub() g.Printing.DrawForGraphics(g.CreateGraphics))
+        Assert.StartsWith(rm.GetString("Err55"), ex.Message)
+        v.Expression(0, 0) = "cell(1,0)" : v.Expression(1, 0) = "cell(0,0)"
+        ex = Assert.Throws(Of InvalidAccessException)(Sub() g.Printing.DrawForGraphics(g.CreateGraphics))
+        Assert.Equal(rm.GetString("Err49"), ex.Message)
+        Assert.Throws(Of InvalidAccessException)(Sub() g.Draw())
+        v.Expression(0, 0) = "1+2" : v.DeleteExpression(1, 0)
+        g.Draw()
+        Assert.Equal("3", v(0, 0))
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub CsvAndArraysRoundTrip()
+        Dim g = NewGrid(1, 1), v = g.Values
+        v.FromCSV("a" & vbTab & "b" & vbCrLf & "c")
+        Assert.Equal({2, 2}, {g.Rows, g.Cols})
+        Assert.Equal("a" & vbTab & "b" & vbCrLf & "c" & vbTab, v.ToCSV())
+        Dim arr = v.ToArray()
+        v.FromCSV("x;y;z", ";")
+        v.FromArray(arr)
+        Assert.Equal({"a", "b", "c", ""}, {v(0, 0), v(0, 1), v(1, 0), v(1, 1)})
+        g.FindForm.Dispose()
+    End Sub
 End Class

@@ -437,18 +437,21 @@ Partial Public Class Drawing
 
         BGraphics = DirectCast(e.Graphics, System.Drawing.Graphics)
         BGraphics.Clear(System.Drawing.Color.White)
-        ' True leaves out focus and scroll bars.
-        DrawBase(True)
-        ' Whitens the right and bottom margins over anything drawn past them, starting half a
-        ' pixel inside each margin.
-        BGraphics.FillRectangle(Brushes.White, New RectangleF(e.PageBounds.Size.Width - e.PageSettings.Margins.Right - 0.5F, 0, e.PageSettings.Margins.Right, e.PageBounds.Size.Height))
-        BGraphics.FillRectangle(Brushes.White, New RectangleF(0, e.PageBounds.Size.Height - e.PageSettings.Margins.Bottom - 0.5F, e.PageBounds.Size.Width, e.PageSettings.Margins.Bottom))
+        ' True leaves out focus and scroll bars. A formula error is passed on after the grid is
+        ' put back.
+        Try
+            DrawBase(True)
+            ' Whitens the right and bottom margins over anything drawn past them, starting half a
+            ' pixel inside each margin.
+            BGraphics.FillRectangle(Brushes.White, New RectangleF(e.PageBounds.Size.Width - e.PageSettings.Margins.Right - 0.5F, 0, e.PageSettings.Margins.Right, e.PageBounds.Size.Height))
+            BGraphics.FillRectangle(Brushes.White, New RectangleF(0, e.PageBounds.Size.Height - e.PageSettings.Margins.Bottom - 0.5F, e.PageBounds.Size.Width, e.PageSettings.Margins.Bottom))
+        Finally
+            NeverDrawA = False
 
-        NeverDrawA = False
-
-        CKG.BackColor = saveBackColor
-        CKG.Size = saveSize
-        MarginsA = SaveMargin
+            CKG.BackColor = saveBackColor
+            CKG.Size = saveSize
+            MarginsA = SaveMargin
+        End Try
     End Sub
 
 
@@ -466,12 +469,13 @@ Partial Public Class Drawing
 
         BGraphics = g
         BGraphics.Clear(System.Drawing.Color.White)
-        DrawBase(True)
-
-        NeverDrawA = False
-
-        CKG.BackColor = saveBackColor
-        CKG.Size = saveSize
+        Try
+            DrawBase(True)
+        Finally
+            NeverDrawA = False
+            CKG.BackColor = saveBackColor
+            CKG.Size = saveSize
+        End Try
     End Sub
 
 #End Region '======================================================================================Internal Methods
@@ -521,7 +525,12 @@ Partial Public Class Drawing
         End Try
 
         BGraphics.Clear(CKG.BackColor)
-        DrawBase(False)
+        Try
+            DrawBase(False)
+        Catch
+            IsNowDrawing = False
+            Throw
+        End Try
 
         ' Render errors are ignored. The picture stays in BufferedG for ReDraw.
         Try : BufferedG.Render() : Catch ex As Exception : End Try

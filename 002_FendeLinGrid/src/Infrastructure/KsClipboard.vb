@@ -570,7 +570,7 @@ Public Class KsClipboard
 
 		Dim MyClipFile As String = KsgClip.GetEnv("ClipFile", String.Empty)
 		Dim MyClipSeq As Integer = KsgClip.GetEnv(MyClipFile, "-1")
-		Dim savedClipSeq As DateTime = DateTime.FromOADate(CLng(KsgClip.GetEnv("Seq", Now.AddDays(-1).ToOADate.ToString())))
+		Dim savedClipSeq As DateTime = DateTime.FromOADate(CDbl(KsgClip.GetEnv("Seq", Now.AddDays(-1).ToOADate.ToString())))
 
 		' Only the block saved by this instance's most recent copy is restored. If the sequence
 		' number differs or the file is gone, pasting leaves formatting untouched.
@@ -790,7 +790,7 @@ Public Class KsClipboard
 	Friend Function IsMyClipboard() As Boolean
 		Dim savedClipSeq As DateTime = DateTime.FromOADate(CDbl(KsgClip.GetEnv("Seq", Now.AddDays(-1).ToOADate.ToString())))
 		Dim savedClipFile As String = KsgClip.GetEnv("ClipFile", String.Empty)
-		Dim savedClipSeqA As Integer = CInt(KsgClip.GetEnv("ClipSeq", "-1"))
+		Dim savedClipSeqA As Integer = CInt(KsgClip.GetEnv(savedClipFile, "-1"))
 		' True only when the stored copy time equals this instance's last copy time and a file
 		' name is stored. A later copy that rewrites "Seq" makes this False.
 		If DateTime.FromOADate(CDbl(KsgClip.GetEnv("Seq", Now.AddDays(-1).ToOADate.ToString()))) <> DateTime.FromOADate(MyClipTime.ToOADate()) OrElse savedClipFile = "" Then
