@@ -1,0 +1,170 @@
+Imports FendeLin.Grid
+
+' One test per job a user does with mouse and keys. G is a caller's subclass that sends input
+' through the control's own On* members, with the pointer placed where the input happens (the grid
+' reads the live pointer position).
+Public Class InteractiveTests
+    Private Class G
+        Inherits RaltaLia
+        Sub Send(kind As String, x As Integer, y As Integer, Optional b As MouseButtons = MouseButtons.Left)
+            Cursor.Position = PointToScreen(New Point(x, y))
+            Application.DoEvents()
+            Dim e As New MouseEventArgs(b, 1, x, y, If(kind = "wheel", -120, 0))
+            Select Case kind
+                Case "move" : OnMouseMove(e)
+                Case "down" : OnMouseDown(e)
+                Case "up" : OnMouseUp(e)
+                Case "wheel" : OnMouseWheel(e)
+            End Select
+            Application.DoEvents()
+        End Sub
+        Sub Key(k As Keys)
+            OnKeyDown(New KeyEventArgs(k))
+        End Sub
+        Sub ClickOn(c As Control)
+            InvokeOnClick(c, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Private Shared Function Show() As G
+        Dim f As New Form With {.ClientSize = New Size(400, 300), .StartPosition = FormStartPosition.Manual, .Location = Point.Empty}
+        Dim g As New G With {.Dock = DockStyle.Fill, .Rows = 30, .Cols = 12, .FixedRows = 1, .FixedCols = 1}
+        f.Controls.Add(g)
+        f.Show()
+        g.Draw()
+        Application.DoEvents()
+        Return g
+    End Function
+
+    <Fact>
+    Public Sub CellsAndScrollBarsAreDrawnAndScrollingMovesTheView()
+        Dim g = Show()
+        g.Cell(2, 2).BackColor = Color.Red
+        g.Draw()
+        Dim r = g.Cell(2, 2).InnerRect
+        Using bmp As New Bitmap(g.Width, g.Height), gr = Graphics.FromImage(bmp)
+            gr.CopyFromScreen(g.PointToScreen(Point.Empty), Point.Empty, g.Size)
+            Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(r.Right - 3, r.Bottom - 3).ToArgb())
+            Dim v = g.Controls.OfType(Of VScrollBar).Single()
+            Assert.True(v.Visible)
+            Assert.NotEqual(Color.Red.ToArgb(), bmp.GetPixel(v.Left + 8, v.Top + 40).ToArgb())
+        End Using
+        g.Send("wheel", r.X, r.Y)
+        g.SetFocus(2, 11, True)
+        Assert.True(g.TopRow > 1 AndAlso g.LeftCol > 1)
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ClickAndKeysMoveTheFocusAndSelectARange()
+        Dim g = Show()
+        Dim r = g.Cell(2, 1).FlameRect
+        g.Send("down", r.X + 9, r.Y + 9)
+        g.Send("up", r.X + 9, r.Y + 9)
+        g.Key(Keys.Down)
+        g.Key(Keys.Enter)
+        g.Focusing.MovingDirectionOfFocus = MovingDirectionFocus.Down
+        g.Key(Keys.Enter)
+        g.Key(Keys.Shift Or Keys.Right)
+        Assert.Equal({4, 2, 4, 3}, {g.Focusing.Row1, g.Focusing.Col1, g.Focusing.Row2, g.Focusing.Col2})
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub TheCheckBoxEditorRaisesItsEventsAndItsKeysMoveOnWithTheValue()
+        Dim g = Show()
+        g.Cell(2, 2).CellType = CellTypes.CheckBox
+        g.Values(2, 2) = "1"
+        Dim seen As New List(Of String)
+        AddHandler g.Editer_CheckedChanged, Sub(s, e, t) seen.Add(t.ToString())
+        AddHandler g.AfterCellChange, Sub(s, e) seen.Add(e.NewRow & "," & e.NewCol)
+        g.SetFocus(2, 2, False)
+        g.Focusing.ShowEditer()
+        g.Focusing.EditerCheckBox.Checked = False
+        ' The Down key as the check box gets it from the window system.
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(g.Focusing.EditerCheckBox, {New KeyEventArgs(Keys.Down)})
+        Assert.Equal({"CheckBox", "3,2"}, seen.Skip(seen.Count - 2))
+        Assert.Equal("0", g.Values.ValueString(2, 2))
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DraggingAColumnEdgeResizesItWithTheSizeTipAndARightClickOpensTheMenu()
+        Dim g = Show()
+        Dim r = g.Cell(1, 1).FlameRect, resized = 0, tip = ""
+        AddHandler g.AfterCellResize, Sub(s, e) resized += 1
+        g.Send("move", r.Right, r.Top + 5)
+        g.Send("down", r.Right, r.Top + 5)
+        g.Send("move", r.Right + 20, r.Top + 5)
+        If g.Mouse.LabelTip.Visible Then tip = g.Mouse.LabelTip.Text
+        g.Send("up", r.Right + 20, r.Top + 5)
+        Assert.StartsWith("C1 ", tip)
+        Assert.Equal(1, resized)
+        Assert.InRange(g.Col(1).Width, 75, 85)
+        ' A right click inside the focus opens the context menu and keeps the focus.
+        g.SetFocus(2, 2, False)
+        r = g.Cell(2, 2).FlameRect
+        g.Send("down", r.X + 9, r.Y + 9, MouseButtons.Right)
+        Assert.Equal(2, g.Focusing.Row)
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub InsertingARowWhileACopyFrameBlinksKeepsTheGrid()
+        Dim g = Show()
+        g.SetFocus(2, 2, False)
+        g.Focusing.Copy(2, 2)
+        g(3).Add(1)
+        Assert.Equal(31, g.Rows)
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ACommentPopUpIsShownEditedAndHiddenWithItsEvents()
+        Dim g = Show()
+        g.Values.Comment(2, 2) = "old"
+        g.Draw()
+        Dim seen As New List(Of String)
+        AddHandler g.CommentPopUp_VisibleChanged, Sub(s, e) seen.Add(CType(s, Control).Visible.ToString())
+        AddHandler g.CommentPopUp_ExitedEditable, Sub(s, e) seen.Add("exited")
+        g.CommentPopUp.ShowByIndex(2, 2)
+        Assert.Equal("old", g.CommentPopUp.Text)
+        g.CommentPopUp.Text = "new"
+        g.CommentPopUp.Hide()
+        Assert.Equal({"True", "False", "exited"}, seen)
+        Assert.Equal("new", g.Values.Comment(2, 2))
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ACellToolTipShowsUnderThePointerAndHidesWithItsEvents()
+        Dim g = Show()
+        g.Values.CellToolTip(2, 2) = "tip"
+        g.Draw()
+        Dim seen As New List(Of String)
+        AddHandler g.CellToolTip_VisibleChanged, Sub(s, e) seen.Add(CType(s, Control).Visible.ToString())
+        AddHandler g.CellToolTip_Click, Sub(s, e) seen.Add("click")
+        Dim r = g.Cell(2, 2).FlameRect
+        g.Send("move", r.X + 9, r.Y + 9)
+        Assert.Equal("tip", g.CellToolTip.Text)
+        g.ClickOn(g.CellToolTip.LabelTip)
+        Assert.Equal({"True", "False", "click"}, seen)
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub PickingAMonthSetsTheCalendarValue()
+        Using f As New Form, cal As New KsYearCalendar
+            f.Controls.Add(cal)
+            f.Show()
+            Application.DoEvents()
+            Dim changed = 0
+            AddHandler cal.ValueChanged, Sub(s, e) changed += 1
+            Dim inner = cal.Controls.OfType(Of RaltaLia).Single()
+            inner.SetFocus(2, 2, False)
+            Show().ClickOn(inner)
+            Assert.Equal(New Date(Now.Year, 5, 1), cal.Value)
+            Assert.Equal(If(Now.Month = 5, 0, 1), changed)
+        End Using
+    End Sub
+End Class
