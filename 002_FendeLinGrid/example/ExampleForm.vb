@@ -30,6 +30,8 @@ Public Class ExampleForm
             .Values.ValueString(1, 3) = "Fruit"
             .Cell(1, 4, 3, 4).CellType = CellTypes.CheckBox
             .Values(1, 4) = True
+            .Values.Icon(4, 1) = SystemIcons.Information
+            .Cell(4, 2).WallPaper = SystemIcons.Warning.ToBitmap()
         End With
         ' Mono's PictureBox shows nothing of the 24-bit bitmaps DrawImage returns, so a copy is shown.
         Dim bar As New BarChart With {.Size = New Size(130, 40)}

@@ -67,6 +67,10 @@ Public Class InteractiveTests
         g.Key(Keys.Enter)
         g.Key(Keys.Shift Or Keys.Right)
         Assert.Equal({4, 2, 4, 3}, {g.Focusing.Row1, g.Focusing.Col1, g.Focusing.Row2, g.Focusing.Col2})
+        g.Focusing.MovingDirectionOfFocus = MovingDirectionFocus.RightCrLf
+        g.SetFocus(5, 11, True)
+        g.Key(Keys.Enter)
+        Assert.Equal({6, 1}, {g.Focusing.Row, g.Focusing.Col})
         g.FindForm().Dispose()
     End Sub
 
@@ -78,8 +82,9 @@ Public Class InteractiveTests
         Dim seen As New List(Of String)
         AddHandler g.Editer_CheckedChanged, Sub(s, e, t) seen.Add(t.ToString())
         AddHandler g.AfterCellChange, Sub(s, e) seen.Add(e.NewRow & "," & e.NewCol)
+        g.Focusing.EnterEditableMethod = EnterEditableMethods.EnterEditableByFocus
         g.SetFocus(2, 2, False)
-        g.Focusing.ShowEditer()
+        Assert.True(g.Focusing.EditerCheckBox.Visible)
         g.Focusing.EditerCheckBox.Checked = False
         ' The Down key as the check box gets it from the window system.
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(g.Focusing.EditerCheckBox, {New KeyEventArgs(Keys.Down)})
