@@ -152,4 +152,58 @@ Public Class DataTests
         Assert.Equal({"a", "b", "c", ""}, {v(0, 0), v(0, 1), v(1, 0), v(1, 1)})
         g.FindForm.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub PrintPreviewPagesAreDrawn()
+        Dim g = NewGrid(60, 12), pages As New List(Of Image)
+        For r = 0 To 59 : g.Values(r, 0) = "R" & r : Next
+        g.Values.Comment(2, 2) = "printed note"
+        g.Draw() : g.CommentPopUp.ShowByIndex(2, 2)
+        ' Mono previews only when a printer queue is installed (cupsd with any queue).
+        Dim size = g.Size
+        For Each all In {False, True}
+            Dim doc = If(all, g.Printing.PrintDocumentForAll, g.Printing.PrintDocument), pc As New Printing.PreviewPrintController
+            doc.PrintController = pc
+            doc.Print()
+            pages.AddRange(pc.GetPreviewPageInfo().Select(Function(p) p.Image))
+        Next
+        ' One page of the view, then 10 + 2 columns by 40 + 20 rows page by page.
+        Assert.Equal(5, pages.Count)
+        Assert.Equal(size, g.Size)
+        For i = 0 To pages.Count - 1
+            Using b As New Bitmap(pages(i).Width, pages(i).Height), gr = Graphics.FromImage(b)
+                gr.Clear(Color.White) : gr.DrawImage(pages(i), 0, 0)
+                b.Save(IO.Path.Combine(IO.Path.GetTempPath(), "grid-page" & i & ".png"))
+            End Using
+        Next
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ChartsDrawTheirElements()
+        Dim bc As New BarChart With {.Size = New Size(200, 100), .HV = HV.Horizontal, .Direction = Direction.Reverse, .LeftMargin = 10}
+        bc.Elements = {New BarChart.BarChartElement With {.Value = 30, .BarColor = Color.Red, .Text = "red"},
+                       New BarChart.BarChartElement With {.Value = 70, .BarColor = Color.Blue, .Text = "blue", .ForeColor = Color.White}}
+        Dim pc As New PieChart With {.Size = New Size(200, 200), .StartAngle = 90}
+        pc.Elements = {New PieChart.PieChartElement With {.Value = 1, .PieColor = Color.Red, .Text = "a"},
+                       New PieChart.PieChartElement With {.Value = 3, .PieColor = Color.Blue, .Text = "b", .Highlight = True}}
+        Using b As Bitmap = bc.DrawImage(), p As Bitmap = pc.DrawImage()
+            b.Save(IO.Path.Combine(IO.Path.GetTempPath(), "grid-bar.png"))
+            p.Save(IO.Path.Combine(IO.Path.GetTempPath(), "grid-pie.png"))
+            Assert.Equal(Color.Red.ToArgb, b.GetPixel(180, 10).ToArgb)
+            Assert.Equal(Color.Blue.ToArgb, b.GetPixel(60, 10).ToArgb)
+            Assert.Equal(Color.White.ToArgb, b.GetPixel(5, 10).ToArgb)
+            Assert.Equal(Color.Blue.ToArgb, p.GetPixel(150, 100).ToArgb)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CryptRoundTrip()
+        Dim g = NewGrid(1, 1), c As New ClassCrypt(g)
+        Dim s = c.Encrypt("秘密 text")
+        Assert.NotEqual("秘密 text", s)
+        Assert.Equal("秘密 text", c.Decrypt(s))
+        Assert.Equal(New Byte() {1, 2, 3}, c.Decrypt(c.Encrypt(New Byte() {1, 2, 3})))
+        g.FindForm.Dispose()
+    End Sub
 End Class

@@ -725,9 +725,8 @@ Namespace Infrastructure
 
         Friend Function ToByte(ByVal value As String) As Byte()
             Dim UTF8 As New UTF8Encoding()
-            ' VB array bounds are upper bounds, so the array is one byte longer than the encoding
-            ' and ends in a zero byte. An empty string becomes a single zero byte.
-            Dim tmp() As Byte = New Byte(UTF8.GetByteCount(value)) {}
+            ' VB array bounds are upper bounds, so the last index is the byte count - 1.
+            Dim tmp() As Byte = New Byte(UTF8.GetByteCount(value) - 1) {}
             UTF8.GetBytes(value, 0, value.Length, tmp, 0)
             Return tmp
         End Function
