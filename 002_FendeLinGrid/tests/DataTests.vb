@@ -94,13 +94,14 @@ Public Class DataTests
     <Fact>
     Public Sub ClipboardBetweenGridsAndFromText()
         Dim a = NewGrid(3, 3), b = NewGrid(3, 3)
-        a.Values(0, 0) = "p" : a.Values(0, 1) = "q" : a.Values.Comment(0, 0) = "note"
+        a.Values(0, 0) = "p" : a.Values(0, 1) = "q" : a.Values.Comment(0, 0) = "note" : a.Cell(0, 1).BackColor = Color.Red
         a.Focusing.Copy(0, 0, 0, 1)
         b.Focusing.Paste(1, 1)
         Assert.Equal({"p", "q"}, {b.Values(1, 1), b.Values(1, 2)})
         a.Focusing.Cut(0, 0, 0, 1)
         a.Focusing.Paste(2, 0)
         Assert.Equal({"", "p", "q", "note"}, {a.Values(0, 0), a.Values(2, 0), a.Values(2, 1), a.Values.Comment(2, 0)})
+        Assert.Equal(Color.Red.ToArgb, a.Cell(2, 1).BackColor.ToArgb)
         Clipboard.SetText("1" & vbTab & "2" & vbCrLf & "3" & vbTab & "4" & vbCrLf)
         b.Values.FromClipBoard(0, 0, False, True, False)
         Assert.Equal("1,2;3,4", b.Values.ToCSV(0, 0, 1, 1, ",").Replace(vbCrLf, ";"))
@@ -204,6 +205,26 @@ Public Class DataTests
         Assert.NotEqual("秘密 text", s)
         Assert.Equal("秘密 text", c.Decrypt(s))
         Assert.Equal(New Byte() {1, 2, 3}, c.Decrypt(c.Encrypt(New Byte() {1, 2, 3})))
+        g.FindForm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub HeaderClickSorts()
+        Dim g = NewGrid(4, 2)
+        g.FixedRows = 1
+        g.Values.FromArray({{"", "h"}, {"", "b"}, {"", "c"}, {"", "a"}})
+        g.FixedRows = 1
+        g.Sorting.SortByMouse = SortByMouseMethods.Vertical
+        g.Sorting.SortTypeByMouse = SortType.ByString
+        g.Draw()
+        ' Fixed cells have no InnerRect; the header lies just above row 1.
+        Dim r = g.Cell(1, 1).InnerRect, down = GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Cursor.Position = g.PointToScreen(New Point(r.X + r.Width \ 2, r.Y - 5))
+        For Each expected In {"h,a,b,c", "h,c,b,a"}
+            down.Invoke(g, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+            Assert.Equal(expected, String.Join(",", Enumerable.Range(0, 4).Select(Function(i) g.Values(i, 1))))
+        Next
+        Assert.NotNull(g.Values.Icon(0, 1))
         g.FindForm.Dispose()
     End Sub
 End Class
