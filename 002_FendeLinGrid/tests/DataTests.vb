@@ -46,8 +46,8 @@ Public Class DataTests
         Assert.False(g.Cell(3, 1).CanFocus)
         Assert.Equal(Color.Red, g.Cell(3, 1).BackColor)
         g(2).Height = 40 : g.Col(1).Width = 90 : g(1).Visible = False
-        Assert.Equal({40, 90}, {g(2).Height, g.Col(1).Width})
-        Assert.False(g(1).Visible)
+        Assert.Equal({37, 87}, {g.Cell(2, 1).InnerRect.Height, g.Cell(2, 1).InnerRect.Width}) ' inside a 3 px frame
+        Assert.Equal(Rectangle.Empty, g.Cell(1, 1).InnerRect)
         g.DefaultCell.BackColor = Color.Blue
         Assert.Equal(Color.Blue, g.Cell(0, 0).BackColor)
         ' Trimming the grid drops every per-cell entry of the removed cells.
