@@ -79,15 +79,21 @@ Public Class DataTests
         g.FixedRows = 1
         g.Values.FromArray({{"h", "k"}, {"10", "b"}, {"9", "a"}, {"x", "c"}, {"", "d"}})
         g.FixedRows = 1
-        AddHandler g.BeforeSort, Sub(s, e) log.Add("before")
+        AddHandler g.BeforeSort, Sub(s, e)
+                                     log.Add("before")
+                                     e.Cancel = log.Count = 1
+                                 End Sub
         AddHandler g.AfterSort, Sub(s, e) log.Add("after")
+        ' The first sort is cancelled and changes nothing; the next one runs.
+        g.Sorting.VerticalSort(0, SortOrder.Ascending, SortType.ByNumber)
+        Assert.Equal("10", g.Values(1, 0))
         g.Sorting.VerticalSort(0, SortOrder.Ascending, SortType.ByNumber)
         Assert.Equal("h,,9,10,x", String.Join(",", Enumerable.Range(0, 5).Select(Function(r) g.Values.ValueString(r, 0))))
         g.Sorting.VerticalSort(1, SortOrder.Descending, SortType.ByString)
         Assert.Equal("k,d,c,b,a", String.Join(",", Enumerable.Range(0, 5).Select(Function(r) g.Values.ValueString(r, 1))))
         g.FixedRows = 0 : g.FixedCols = 1
         g.Sorting.HorizontalSort(0, SortOrder.Descending, SortType.ByString)
-        Assert.Equal({"before", "after", "before", "after", "before", "after"}, log)
+        Assert.Equal({"before", "before", "after", "before", "after", "before", "after"}, log)
         g.FindForm.Dispose()
     End Sub
 
