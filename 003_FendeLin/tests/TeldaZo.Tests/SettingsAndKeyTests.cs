@@ -1,0 +1,78 @@
+using System.Reflection;
+using FendeLin;
+using FendeLin.Crypt;
+using FendeLin.TeldaZo;
+using FendeLin.TeldaZo.Properties;
+
+namespace TeldaZo.Tests;
+
+/// <summary>Settings, key files and the update check as TeldaZo runs them (forms need a display).</summary>
+public class SettingsAndKeyTests : IDisposable
+{
+    private readonly string _dir = Path.Combine(Path.GetTempPath(), "tz_" + Guid.NewGuid().ToString("N"));
+
+    public SettingsAndKeyTests()
+    {
+        Directory.CreateDirectory(_dir);
+        ClassTeldaZo.C_KsLog = new KsLog { LogPath = _dir, IsDisplayAlerts = false };
+        ClassTeldaZo.C_Ks102 = new ClassKs102();
+    }
+
+    public void Dispose() => Directory.Delete(_dir, true);
+
+    [Fact]
+    public void Settings_SurviveWriteAndRead()
+    {
+        ClassTeldaZo.C_Ks102.ArcFileType = ClassTeldaZo.ArchiveFileType.Enc7z;
+        ClassTeldaZo.C_Ks102.UseMakeIso2 = false;
+        ClassTeldaZo.C_Ks102.LastUpdateCheck = new DateTime(2026, 12, 1);
+        ClassTeldaZo.C_Ks102.UpdateInfUrl = "http://127.0.0.1:8765/update_inf.xml";
+        ClassTeldaZo.C_Ks102.WriteXml(_dir, "settings.xml");
+
+        ClassKs102 read = new();
+        read.ReadXml(_dir, "settings.xml");
+
+        Assert.Equal(ClassTeldaZo.ArchiveFileType.Enc7z, read.ArcFileType);
+        Assert.False(read.UseMakeIso2);
+        Assert.Equal(new DateTime(2026, 12, 1), read.LastUpdateCheck);
+        Assert.Equal("http://127.0.0.1:8765/update_inf.xml", read.UpdateInfUrl);
+    }
+
+    [Fact]
+    public void KeyFile_FillsThePassword_AndLastPwdChecksOnlyThatPassword()
+    {
+        const string password = "Ab!cdefghijklmnopqrstuvwxyz01234";
+        // Written as FormEnv's "create key file" writes it.
+        string keyFile = Path.Combine(_dir, "NoTitle.pwd");
+        File.WriteAllBytes(keyFile, new KsCrypt().Encrypt(KsFunc.ToBytes(password), KsFunc.SubBytes(Resources.ptest, 512, 543)));
+
+        using FormPwdInput form = new();
+        typeof(FormPwdInput).GetMethod("PwdFileInput", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { keyFile });
+
+        Assert.Equal(password, form.StrKey);
+        string check = Convert.ToBase64String(Resources.ptest);
+        Assert.Equal(check, new KsCrypt().Decrypt(ClassTeldaZo.C_Ks102.LastPwd, KsFunc.ToBytes(password)));
+        Assert.NotEqual(check, new KsCrypt().Decrypt(ClassTeldaZo.C_Ks102.LastPwd, KsFunc.ToBytes("another password")));
+    }
+
+    [Fact]
+    public void CheckUpdateInf_IsTrueOnlyForANewerVersionFlaggedStar()
+    {
+        ClassTeldaZo.Is_in_debug_mode = true;
+        string path = Path.Combine(ClassTeldaZo.EnvPath(), "update_inf.xml");
+        const string row = "<update_inf><flg>{0}</flg><version>{1}</version><url>http://127.0.0.1/x.exe</url><size>1</size></update_inf>";
+        try
+        {
+            File.WriteAllText(path, "<root>" + string.Format(row, "", "999.0.0.0") + string.Format(row, "*", "0.0.0.1") + "</root>");
+            Assert.False(KsUpdate.CheckUpdateInf());
+
+            File.WriteAllText(path, "<root>" + string.Format(row, "*", "999.0.0.0") + "</root>");
+            Assert.True(KsUpdate.CheckUpdateInf());
+        }
+        finally
+        {
+            File.Delete(path);
+            ClassTeldaZo.Is_in_debug_mode = false;
+        }
+    }
+}
