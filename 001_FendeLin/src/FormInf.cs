@@ -14,7 +14,8 @@ namespace FendeLin
 
         internal static void ShowDialog(IWin32Window owner, string message, MessageBoxIcon msgBoxIcon, int displayTime)
         {
-            new FormInfBase().ShowDialog(owner, message, msgBoxIcon, displayTime);
+            using var f = new FormInfBase();
+            f.ShowDialog(owner, message, msgBoxIcon, displayTime);
         }
 
         internal static Form Show(string message, MessageBoxIcon msgBoxIcon, int displayTime)

@@ -200,8 +200,9 @@ namespace FendeLin
         private void timer1_Tick(object sender, System.EventArgs e)
         {
             timer1.Enabled = false;
-            this.Hide();
-            this.Dispose();
+            // Close ends a modal loop and enables the owner again (disposing a modal form leaves it disabled under Mono);
+            // it disposes a modeless form, and FormInf disposes a modal one.
+            this.Close();
         }
 
         /// <summary>

@@ -88,6 +88,12 @@ public class FendeLinTests
 		var until = DateTime.Now.AddSeconds(10);
 		while (!inf.IsDisposed && DateTime.Now < until) { Application.DoEvents(); Thread.Sleep(20); }
 		Assert.True(inf.IsDisposed);
+
+		// A modal notice that closes itself leaves its owner usable.
+		using var owner = new Form();
+		owner.Show();
+		FormInf.ShowDialog(owner, "Done", MessageBoxIcon.Information, 200);
+		Assert.True(owner.Enabled);
 	}
 
 	static (HttpListener, string) Serve(Action<HttpListenerResponse> respond)
