@@ -1,4 +1,6 @@
+using System.IO.Compression;
 using System.Reflection;
+using System.Windows.Forms;
 using FendeLin;
 using FendeLin.Crypt;
 using FendeLin.TeldaZo;
@@ -72,6 +74,41 @@ public class SettingsAndKeyTests : IDisposable
         finally
         {
             File.Delete(path);
+            ClassTeldaZo.Is_in_debug_mode = false;
+        }
+    }
+
+    [Fact]
+    public void LogZip_HoldsThisMonthsLog()
+    {
+        const BindingFlags any = BindingFlags.NonPublic | BindingFlags.Instance;
+        ClassTeldaZo.Is_in_debug_mode = true;
+        ClassTeldaZo.C_KsLog.LogPath = ClassTeldaZo.EnvPath();
+        ClassTeldaZo.C_KsLog.LogFileName = "TeldaZo_exe"; // KsLog's name from the entry file, which the test host lacks
+        ClassTeldaZo.C_KsLog.WriteLog("zip test");
+        string log = Path.Combine(ClassTeldaZo.EnvPath(), ClassTeldaZo.C_KsLog.LogFileName + DateTime.Now.ToString("_yyyyMM") + ".log");
+        string zip = Path.Combine(_dir, "logs.zip");
+        try
+        {
+            using FormEnv env = new();
+            SaveFileDialog dialog = (SaveFileDialog)typeof(FormEnv).GetField("saveFileDialog1", any).GetValue(env);
+            // Answers Mono's managed save dialog: the target goes into its file name box, then Save.
+            using System.Windows.Forms.Timer timer = new() { Interval = 300 };
+            timer.Tick += (_, _) =>
+            {
+                timer.Stop();
+                ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", any).GetValue(dialog)).Text = zip;
+                ((Button)typeof(FileDialog).GetField("openSaveButton", any).GetValue(dialog)).PerformClick();
+            };
+            timer.Start();
+            typeof(FormEnv).GetMethod("buttonCreateZipFile_Click", any).Invoke(env, new object[] { env, EventArgs.Empty });
+
+            using ZipArchive archive = ZipFile.OpenRead(zip);
+            Assert.Equal(new[] { Path.GetFileName(log) }, archive.Entries.Select(e => e.Name));
+        }
+        finally
+        {
+            File.Delete(log);
             ClassTeldaZo.Is_in_debug_mode = false;
         }
     }
