@@ -1272,6 +1272,7 @@ internal partial class FormMain : Form
 
         FormEnv f1 = new();
         f1.ShowDialog();
+        f1.Dispose();
 
         SetLabelTopText(ClassTeldaZo.C_Ks102.ArcFileType);
 
