@@ -123,8 +123,9 @@ Public Class DataTests
         v.Expression(0, 1) = "(cell(0,0)+1)*3-2^2/4 mod 5"
         v.Expression(1, 1) = "sum(0,0,2,0)+max(0,0,2,0)-min(0,0,2,0)"
         v.Expression(2, 1) = "average(0,0,2,0)*stdiv(0,0,2,0)+count(0,0,3,0)+sqrt(abs(-16))+pow(2,3)"
+        v.Expression(3, 1) = "8/-(2)+2^-(1)-10/-min(0,0,2,0)"
         g.Draw()
-        Assert.Equal({"8", "16", "23"}, {v(0, 1), v(1, 1), v(2, 1)})
+        Assert.Equal({"8", "16", "23", "1.5"}, {v(0, 1), v(1, 1), v(2, 1), v(3, 1)})
         v(0, 0) = 5
         g.Draw()
         Assert.Equal({"17", "17"}, {v(0, 1), v(1, 1)})

@@ -167,7 +167,9 @@ Public Class InteractiveTests
             AddHandler cal.ValueChanged, Sub(s, e) changed += 1
             Dim inner = cal.Controls.OfType(Of RaltaLia).Single()
             inner.SetFocus(2, 2, False)
-            Show().ClickOn(inner)
+            Using h As New G
+                h.ClickOn(inner)
+            End Using
             Assert.Equal(New Date(Now.Year, 5, 1), cal.Value)
             Assert.Equal(If(Now.Month = 5, 0, 1), changed)
         End Using

@@ -24,8 +24,10 @@ Namespace Infrastructure
                 Select Case c
                     Case "("
                         If num = "-" Then
-                            num = "-1"
-                            PushOperator("*", num, output, stack)
+                            ' "-(" is "-1*(": that * binds only what follows, so nothing is popped.
+                            output.Add("-1")
+                            num = ""
+                            stack.Push("*")
                         ElseIf num <> "" Then
                             output.Add(num)
                             num = ""

@@ -711,7 +711,7 @@ Namespace Infrastructure
             Try
                 Dim UTF8 As New UTF8Encoding()
                 Dim tmp As String = UTF8.GetString(value)
-                ' A lone zero byte, as ToByte produces for "", maps back to String.Empty.
+                ' A lone zero byte maps back to String.Empty.
                 If tmp = vbNullChar Then
                     tmp = String.Empty
                 End If
