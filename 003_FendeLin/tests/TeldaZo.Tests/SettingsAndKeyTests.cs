@@ -40,16 +40,47 @@ public class SettingsAndKeyTests : IDisposable
         Assert.Equal("http://127.0.0.1:8765/update_inf.xml", read.UpdateInfUrl);
     }
 
-    [Fact]
-    public void KeyFile_FillsThePassword_AndLastPwdChecksOnlyThatPassword()
+    private const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Instance;
+
+    /// <summary>Answers FormEnv's (Mono's managed) save dialog: the target goes into its file name box, then Save.</summary>
+    private static void AnswerSaveDialog(FormEnv env, string path)
     {
-        const string password = "Ab!cdefghijklmnopqrstuvwxyz01234";
-        // Written as FormEnv's "create key file" writes it.
+        SaveFileDialog dialog = (SaveFileDialog)typeof(FormEnv).GetField("saveFileDialog1", Any).GetValue(env);
+        ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", Any).GetValue(dialog)).Text = path;
+        ((Button)typeof(FileDialog).GetField("openSaveButton", Any).GetValue(dialog)).PerformClick();
+    }
+
+    [Fact]
+    public void KeyFile_FromFormEnv_FillsThePassword_AndLastPwdChecksOnlyThatPassword()
+    {
         string keyFile = Path.Combine(_dir, "NoTitle.pwd");
-        File.WriteAllBytes(keyFile, new KsCrypt().Encrypt(KsFunc.ToBytes(password), KsFunc.SubBytes(Resources.ptest, 512, 543)));
+        string password = null;
+        using (FormEnv env = new())
+        {
+            using System.Windows.Forms.Timer timer = new() { Interval = 300 };
+            bool answered = false;
+            timer.Tick += (_, _) =>
+            {
+                FormCreatedKey shown = Application.OpenForms.OfType<FormCreatedKey>().FirstOrDefault();
+                if (shown != null)
+                {
+                    timer.Stop();
+                    password = ((TextBox)typeof(FormCreatedKey).GetField("textBoxKey", Any).GetValue(shown)).Text;
+                    shown.Close();
+                }
+                else if (!answered)
+                {
+                    answered = true;
+                    AnswerSaveDialog(env, keyFile);
+                }
+            };
+            timer.Start();
+            typeof(FormEnv).GetMethod("buttonCreateKeyFile_Click", Any).Invoke(env, new object[] { env, EventArgs.Empty });
+        }
+        Assert.Equal(32, password.Length);
 
         using FormPwdInput form = new();
-        typeof(FormPwdInput).GetMethod("PwdFileInput", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { keyFile });
+        typeof(FormPwdInput).GetMethod("PwdFileInput", Any).Invoke(form, new object[] { keyFile });
 
         Assert.Equal(password, form.StrKey);
         string check = Convert.ToBase64String(Resources.ptest);
@@ -81,7 +112,6 @@ public class SettingsAndKeyTests : IDisposable
     [Fact]
     public void LogZip_HoldsThisMonthsLog()
     {
-        const BindingFlags any = BindingFlags.NonPublic | BindingFlags.Instance;
         ClassTeldaZo.Is_in_debug_mode = true;
         ClassTeldaZo.C_KsLog.LogPath = ClassTeldaZo.EnvPath();
         ClassTeldaZo.C_KsLog.LogFileName = "TeldaZo_exe"; // KsLog's name from the entry file, which the test host lacks
@@ -91,17 +121,14 @@ public class SettingsAndKeyTests : IDisposable
         try
         {
             using FormEnv env = new();
-            SaveFileDialog dialog = (SaveFileDialog)typeof(FormEnv).GetField("saveFileDialog1", any).GetValue(env);
-            // Answers Mono's managed save dialog: the target goes into its file name box, then Save.
             using System.Windows.Forms.Timer timer = new() { Interval = 300 };
             timer.Tick += (_, _) =>
             {
                 timer.Stop();
-                ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", any).GetValue(dialog)).Text = zip;
-                ((Button)typeof(FileDialog).GetField("openSaveButton", any).GetValue(dialog)).PerformClick();
+                AnswerSaveDialog(env, zip);
             };
             timer.Start();
-            typeof(FormEnv).GetMethod("buttonCreateZipFile_Click", any).Invoke(env, new object[] { env, EventArgs.Empty });
+            typeof(FormEnv).GetMethod("buttonCreateZipFile_Click", Any).Invoke(env, new object[] { env, EventArgs.Empty });
 
             using ZipArchive archive = ZipFile.OpenRead(zip);
             Assert.Equal(new[] { Path.GetFileName(log) }, archive.Entries.Select(e => e.Name));
