@@ -80,10 +80,12 @@ public class KsIsoTests : IDisposable
     [Fact]
     public void MakeZip2_7zWithPassword_OpensOnlyWithIt()
     {
-        Assert.Equal("Complete", new KsIso().MakeZip2(Dest(".7z"), _src, SevenZipStandIn(), new Progress<string>(), "pass word"));
+        // Key-file passwords may hold backslashes and quotes.
+        const string password = @"pass \\word ""x\";
+        Assert.Equal("Complete", new KsIso().MakeZip2(Dest(".7z"), _src, SevenZipStandIn(), new Progress<string>(), password));
 
-        Assert.NotEqual(0, Run7z($"t -pwrong \"{Dest(".7z")}\""));
-        Assert.Equal(0, Run7z($"x -y \"-ppass word\" \"-o{Path.Combine(_dir, "out")}\" \"{Dest(".7z")}\""));
+        Assert.NotEqual(0, Run7z($"t \"{Dest(".7z")}\"", "wrong"));
+        Assert.Equal(0, Run7z($"x -y \"-o{Path.Combine(_dir, "out")}\" \"{Dest(".7z")}\"", password));
         Assert.Equal("alpha", File.ReadAllText(Path.Combine(_dir, "out", "a.txt")));
     }
 
@@ -105,9 +107,12 @@ public class KsIsoTests : IDisposable
         throw new FileNotFoundException("stubs/7z/7z.exe");
     }
 
-    private static int Run7z(string arguments)
+    /// <summary>Runs 7z through bash, with the password in the environment so that no quoting rule touches it.</summary>
+    private static int Run7z(string arguments, string password)
     {
-        using Process p = Process.Start(new ProcessStartInfo("7z", arguments) { UseShellExecute = false, RedirectStandardOutput = true });
+        ProcessStartInfo psi = new("bash", $"-c '7z {arguments} \"-p$PW\"'") { UseShellExecute = false, RedirectStandardOutput = true };
+        psi.EnvironmentVariables["PW"] = password;
+        using Process p = Process.Start(psi);
         p.StandardOutput.ReadToEnd();
         p.WaitForExit();
         return p.ExitCode;

@@ -89,6 +89,18 @@ public class SettingsAndKeyTests : IDisposable
     }
 
     [Fact]
+    public void AFolderNamedLikeAListedOne_IsRefused()
+    {
+        Directory.CreateDirectory(Path.Combine(_dir, "a", "Photos"));
+        Directory.CreateDirectory(Path.Combine(_dir, "b", "Photos"));
+        using FormMain form = new();
+        form.Show();
+        MethodInfo add = typeof(FormMain).GetMethod("RaltaLiaAddDataFromArrey", Any);
+        Assert.True((bool)add.Invoke(form, new object[] { new[] { Path.Combine(_dir, "a", "Photos") } }));
+        Assert.False((bool)add.Invoke(form, new object[] { new[] { Path.Combine(_dir, "b", "Photos") } }));
+    }
+
+    [Fact]
     public void CheckUpdateInf_IsTrueOnlyForANewerVersionFlaggedStar()
     {
         ClassTeldaZo.Is_in_debug_mode = true;

@@ -1188,8 +1188,8 @@ internal partial class FormMain : Form
             {
                 // Names are compared by their last path element only, because destinations are
                 // built from that name. For example, C:\A\Photos and D:\B\Photos clash even though
-                // they are different folders.
-                if (KsFunc.GetLastElement(raltaLia1.Values.get_ValueString(i1, 0), "\\") == KsFunc.GetLastElement(s0, "\\"))
+                // they are different folders (/a/Photos and /b/Photos on Linux).
+                if (KsFunc.GetLastElement(raltaLia1.Values.get_ValueString(i1, 0), Path.DirectorySeparatorChar.ToString()) == KsFunc.GetLastElement(s0, Path.DirectorySeparatorChar.ToString()))
                 {
                     FormInf.ShowDialog(Properties.Resources.Same_name, MessageBoxIcon.Warning, 1500);
                     return false;

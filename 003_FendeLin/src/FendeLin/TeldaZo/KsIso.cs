@@ -2,6 +2,7 @@ using System.Diagnostics;
 using System.IO.Compression;
 using System.Runtime.InteropServices;
 using System.Runtime.InteropServices.ComTypes;
+using System.Text.RegularExpressions;
 using IMAPI2FS;
 
 namespace FendeLin.TeldaZo;
@@ -164,7 +165,12 @@ internal class KsIso
             string arguments = $"a -t{Path.GetExtension(destFile).TrimStart('.')} \"{destFile}\" \"{source}\"";
             if (!string.IsNullOrEmpty(password))
             {
-                arguments += $" \"-p{password.Replace("\"", "\\\"")}\"";
+                // Mono splits arguments by shell rules, where a backslash escapes; Windows doubles only the
+                // backslashes before a quote or the end. Key-file passwords may hold both characters.
+                string escaped = Environment.OSVersion.Platform == PlatformID.Unix
+                    ? password.Replace("\\", "\\\\").Replace("\"", "\\\"")
+                    : Regex.Replace(password, @"(\\*)(""|$)", m => m.Groups[1].Value + m.Groups[1].Value + (m.Groups[2].Value == "\"" ? "\\\"" : ""));
+                arguments += $" \"-p{escaped}\"";
             }
 
             ProcessStartInfo psi = new(sevenZipPath, arguments)
