@@ -2,6 +2,7 @@ using System.IO.Compression;
 using System.Reflection;
 using System.Windows.Forms;
 using FendeLin;
+using FendeLin.Grid;
 using FendeLin.Crypt;
 using FendeLin.TeldaZo;
 using FendeLin.TeldaZo.Properties;
@@ -98,6 +99,58 @@ public class SettingsAndKeyTests : IDisposable
         MethodInfo add = typeof(FormMain).GetMethod("RaltaLiaAddDataFromArrey", Any);
         Assert.True((bool)add.Invoke(form, new object[] { new[] { Path.Combine(_dir, "a", "Photos") } }));
         Assert.False((bool)add.Invoke(form, new object[] { new[] { Path.Combine(_dir, "b", "Photos") } }));
+    }
+
+    /// <summary>Runs FormMain's drop job on the given folder; each FormMsgBox is answered with the named button and its text kept.</summary>
+    private static List<string> RunDropJob(FormMain form, string folder, string button)
+    {
+        List<string> shown = new();
+        using System.Windows.Forms.Timer timer = new() { Interval = 200 };
+        timer.Tick += (_, _) =>
+        {
+            foreach (FormMsgBox box in Application.OpenForms.OfType<FormMsgBox>().Where(f => f.Visible).ToList())
+            {
+                shown.Add(box.Msg_Message);
+                ((Button)typeof(FormMsgBox).GetField(button, Any).GetValue(box)).PerformClick();
+            }
+        };
+        timer.Start();
+        Assert.True((bool)typeof(FormMain).GetMethod("RaltaLiaAddDataFromArrey", Any).Invoke(form, new object[] { new[] { folder } }));
+        typeof(FormMain).GetMethod("MakeByDragDrop", Any).Invoke(form, null);
+        RaltaLia grid = (RaltaLia)typeof(FormMain).GetField("raltaLia1", Any).GetValue(form);
+        for (DateTime end = DateTime.Now.AddSeconds(20); grid.Rows > 0 && DateTime.Now < end;)
+        {
+            Application.DoEvents();
+            Thread.Sleep(20);
+        }
+        return shown;
+    }
+
+    [Fact]
+    public void ZipOfAMissingFolder_ShowsTheWarningNamingIt()
+    {
+        ClassTeldaZo.C_Ks102.ArcFileType = ClassTeldaZo.ArchiveFileType.Zip;
+        string missing = Path.Combine(_dir, "Missing");
+        using FormMain form = new();
+        form.Show();
+
+        Assert.Equal(new[] { missing + ": " + Resources.The_folder_is_invalid }, RunDropJob(form, missing, "button3"));
+    }
+
+    [Fact]
+    public void NoToOverwrite_ResetsTheWindowForTheNextDrop()
+    {
+        ClassTeldaZo.C_Ks102.ArcFileType = ClassTeldaZo.ArchiveFileType.Iso;
+        string folder = Path.Combine(_dir, "Photos");
+        Directory.CreateDirectory(folder);
+        File.WriteAllText(folder + ".iso", "old");
+        using FormMain form = new();
+        form.Show();
+
+        Assert.Single(RunDropJob(form, folder, "button3")); // YesNo: button3 is No
+        Assert.Equal("old", File.ReadAllText(folder + ".iso"));
+        Assert.Equal(0, ((RaltaLia)typeof(FormMain).GetField("raltaLia1", Any).GetValue(form)).Rows);
+        Assert.True(((Label)typeof(FormMain).GetField("labelFolder", Any).GetValue(form)).Visible);
     }
 
     [Fact]

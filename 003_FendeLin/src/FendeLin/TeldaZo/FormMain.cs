@@ -447,6 +447,16 @@ internal partial class FormMain : Form
             if (MsgBox.ShowDialog(Properties.Resources.Do_you_want_to_overwrite1 + "\r\n" + Properties.Resources.Do_you_want_to_overwrite2,
                                 "TeldaZo", MessageBoxButtons.YesNo, MessageBoxIcon.Information) == DialogResult.No)
             {
+                buttonEnt.Visible = buttonEnt.Enabled;
+                buttonC.Visible = false;
+                SetButtonEjectSize();
+                labelFolder.Visible = true;
+                labelInf.Visible = false;
+                progressBar1.Visible = false;
+                buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
+                raltaLia1.Rows = 0;
+                raltaLia1.Draw();
+                _isMakeIso2 = false;
                 FormInf.ShowDialog(Properties.Resources.The_process_has_been_cancelled, MessageBoxIcon.Warning, 1500);
                 return;
             }
@@ -926,7 +936,7 @@ internal partial class FormMain : Form
                             message += Environment.NewLine;
                         }
 
-                        message = srcPath + ": " + Properties.Resources.The_folder_is_invalid;
+                        message += srcPath + ": " + Properties.Resources.The_folder_is_invalid;
                         isFailed = true;
                     }
                     else
@@ -948,6 +958,11 @@ internal partial class FormMain : Form
                     raltaLia1.get_Cell(i1, 0).BackColor = Color.Cyan;
                     raltaLia1.Draw();
                 }
+            }
+
+            if (!string.IsNullOrEmpty(message))
+            {
+                MsgBox.ShowDialog(message, ClassTeldaZo.AppFullName, MessageBoxIcon.Warning);
             }
 
             // Success is announced only if no row failed.
