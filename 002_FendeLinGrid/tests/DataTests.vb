@@ -113,6 +113,10 @@ Public Class DataTests
         Assert.Equal("1,2;3,4", b.Values.ToCSV(0, 0, 1, 1, ",").Replace(vbCrLf, ";"))
         b.Values.ToClipboard(0, 0, 1, 0)
         Assert.Equal("1" & vbCrLf & "3" & vbCrLf, Clipboard.GetText())
+        a.Values(0, 0) = "Ñandú 東京"
+        a.Focusing.Copy(0, 0)
+        b.Focusing.Paste(0, 0)
+        Assert.Equal("Ñandú 東京", b.Values(0, 0))
         a.FindForm.Dispose() : b.FindForm.Dispose()
     End Sub
 

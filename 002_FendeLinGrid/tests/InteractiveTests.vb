@@ -24,6 +24,26 @@ Public Class InteractiveTests
         Sub ClickOn(c As Control)
             InvokeOnClick(c, EventArgs.Empty)
         End Sub
+        ' A key as the window system delivers it: down and its character to the control that holds
+        ' the keyboard focus, up to the one that holds it when the key is let go.
+        Sub Type(k As Keys, Optional c As Char = Nothing)
+            Dim wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            Dim target = FocusedIn(FindForm())
+            wndProc.Invoke(target, {Message.Create(target.Handle, &H100, New IntPtr(k), IntPtr.Zero)})
+            If c <> Nothing Then wndProc.Invoke(target, {Message.Create(target.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)})
+            target = FocusedIn(FindForm())
+            wndProc.Invoke(target, {Message.Create(target.Handle, &H101, New IntPtr(k), IntPtr.Zero)})
+            Application.DoEvents()
+        End Sub
+        Shared Function FocusedIn(c As Control) As Control
+            If c.Focused Then Return c
+            Return c.Controls.Cast(Of Control).Select(Function(x) FocusedIn(x)).FirstOrDefault(Function(x) x IsNot Nothing)
+        End Function
+        ' The grid holds the keyboard focus, as after a click on it.
+        Sub TakeFocus()
+            Controls("TextBoxKeyPreview").Focus()
+            Application.DoEvents()
+        End Sub
     End Class
 
     Private Shared Function Show() As G
@@ -71,6 +91,33 @@ Public Class InteractiveTests
         g.SetFocus(5, 11, True)
         g.Key(Keys.Enter)
         Assert.Equal({6, 1}, {g.Focusing.Row, g.Focusing.Col})
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub AfterAnEditClosedByEnterTheNextKeysReachTheGrid()
+        Dim g = Show()
+        g.SetFocus(2, 2, False)
+        g.TakeFocus()
+        g.Type(Keys.D5, "5"c)
+        g.Type(Keys.Enter)
+        g.Type(Keys.Down)
+        Assert.Equal({3, 3}, {g.Focusing.Row, g.Focusing.Col})
+        g.Type(Keys.D6, "6"c)
+        g.Type(Keys.Enter)
+        Assert.Equal({"5", "6"}, {g.Values(2, 2), g.Values(3, 3)})
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SpaceTogglesACheckBoxCell()
+        Dim g = Show()
+        g.Cell(2, 2).CellType = CellTypes.CheckBox
+        g.Values(2, 2) = "0"
+        g.SetFocus(2, 2, False)
+        g.TakeFocus()
+        g.Type(Keys.Space, " "c)
+        Assert.True(g.Focusing.EditerCheckBox.Checked)
         g.FindForm().Dispose()
     End Sub
 
@@ -132,12 +179,16 @@ Public Class InteractiveTests
         Dim seen As New List(Of String)
         AddHandler g.CommentPopUp_VisibleChanged, Sub(s, e) seen.Add(CType(s, Control).Visible.ToString())
         AddHandler g.CommentPopUp_ExitedEditable, Sub(s, e) seen.Add("exited")
+        g.SetFocus(2, 2, False)
         g.CommentPopUp.ShowByIndex(2, 2)
         Assert.Equal("old", g.CommentPopUp.Text)
         g.CommentPopUp.Text = "new"
         g.CommentPopUp.Hide()
         Assert.Equal({"True", "False", "exited"}, seen)
         Assert.Equal("new", g.Values.Comment(2, 2))
+        ' The keys after it closes reach the grid.
+        g.Type(Keys.Down)
+        Assert.Equal(3, g.Focusing.Row)
         g.FindForm().Dispose()
     End Sub
 

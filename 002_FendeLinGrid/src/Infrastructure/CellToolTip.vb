@@ -187,7 +187,7 @@ Namespace Infrastructure
                 Else
 
                     Try
-                        CKG.Focus() 'Gridがフォーカスを取り戻す。
+                        CKG.TextBoxKeyPreview.Focus() 'Gridがフォーカスを取り戻す。
                     Catch ex As System.Exception
                         '実行時例外を無視する（focus を置くことが出来ない場合）
                     End Try

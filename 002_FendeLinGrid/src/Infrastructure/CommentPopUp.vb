@@ -391,7 +391,7 @@ Namespace Infrastructure
                 IniData()
 
                 Try
-                    CKG.Focus() 'Gridがコメント入力欄にあるフォーカスを取り戻す。
+                    CKG.TextBoxKeyPreview.Focus() 'Gridがコメント入力欄にあるフォーカスを取り戻す。
                 Catch ex As System.Exception
                     '実行時例外を無視する（focus を置くことが出来ない場合）
                 End Try

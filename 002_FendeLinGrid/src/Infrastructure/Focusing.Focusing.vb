@@ -1986,6 +1986,9 @@ Namespace Infrastructure
                 Case CellTypes.DropDown, CellTypes.DropDownList
                     HideEditerComboBox(ExitEditableA.UpdateA, ExitEditableA.NewValueA)
             End Select
+            ' Windows moves the focus off a hidden editor, Mono leaves it there: the grid's key
+            ' receiver takes it back, so the next keys reach the grid.
+            If CKG.ContainsFocus Then CKG.TextBoxKeyPreview.Focus()
 
             Application.DoEvents()
 

@@ -259,7 +259,7 @@ Public Class KsClipboard
 	''' </summary>
 	''' <param name="strValue"></param>
 	Private Sub SetText(ByVal strValue As String)
-		Clipboard.SetData(DataFormats.Text, strValue)   '  Visual Basic originated
+		Clipboard.SetData(DataFormats.UnicodeText, strValue)   '  Visual Basic originated
 	End Sub
 	''' <summary>
 	''' クリップボードをクリアします。
@@ -267,7 +267,7 @@ Public Class KsClipboard
 	Friend Sub Clear()
 		' Clearing writes an empty string rather than emptying the clipboard, so ContainsText and
 		' FromClipBoard treat it as no text.
-		Clipboard.SetData(DataFormats.Text, String.Empty)
+		Clipboard.SetData(DataFormats.UnicodeText, String.Empty)
 	End Sub
 
 	''' <summary>
@@ -291,8 +291,8 @@ Public Class KsClipboard
 		Dim iData As IDataObject = Clipboard.GetDataObject()   '  Visual Basic originated
 		' Returns an empty string when no text format is present, or no data object at all (Mono's
 		' empty clipboard).
-		If iData IsNot Nothing AndAlso iData.GetDataPresent(DataFormats.Text) Then '  String 型で取得できるか
-			rslt = iData.GetData(DataFormats.Text).ToString()
+		If iData IsNot Nothing AndAlso iData.GetDataPresent(DataFormats.UnicodeText) Then '  String 型で取得できるか
+			rslt = iData.GetData(DataFormats.UnicodeText).ToString()
 		Else
 			rslt = String.Empty
 		End If

@@ -20,6 +20,28 @@ Namespace Infrastructure
             End Select
         End Function
 
+        ' Windows clicks a check box on a Space key-up only after its key-down; Mono clicks on every
+        ' Space key-up. A key-up whose key-down went elsewhere (the grid's, which opened this
+        ' editor and toggled it) does not click.
+        Private SpaceDownA As Boolean
+        Private SkipClickA As Boolean
+
+        Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+            If e.KeyData = Keys.Space Then SpaceDownA = True
+            MyBase.OnKeyDown(e)
+        End Sub
+
+        Protected Overrides Sub OnKeyUp(ByVal e As KeyEventArgs)
+            SkipClickA = e.KeyData = Keys.Space AndAlso Not SpaceDownA
+            If e.KeyData = Keys.Space Then SpaceDownA = False
+            MyBase.OnKeyUp(e)
+            SkipClickA = False
+        End Sub
+
+        Protected Overrides Sub OnClick(ByVal e As EventArgs)
+            If Not SkipClickA Then MyBase.OnClick(e)
+        End Sub
+
         Friend Sub New(ByVal Name As String)
             MyBase.Name = Name
         End Sub
