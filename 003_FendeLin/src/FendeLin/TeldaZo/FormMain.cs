@@ -380,22 +380,12 @@ internal partial class FormMain : Form
 
         buttonDefault.Focus();
 
-        // No Make method runs on this path, so the UI reset their finally blocks would do is
-        // repeated here.
+        // No Make method runs on the early returns below, so ResetAfterCancel does the UI reset
+        // their finally blocks would do.
         if (raltaLia1.Rows == 0)
         {
             FormInf.ShowDialog(Properties.Resources.Please_select_the_folder, MessageBoxIcon.Warning, 1500);
-
-            buttonEnt.Visible = buttonEnt.Enabled;
-            buttonC.Visible = false;
-            SetButtonEjectSize();
-            labelFolder.Visible = true;
-            labelInf.Visible = false;
-            progressBar1.Visible = false;
-            buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
-            raltaLia1.Rows = 0;
-            raltaLia1.Draw();
-            _isMakeIso2 = false;
+            ResetAfterCancel();
             FormInf.ShowDialog(Properties.Resources.Canceled_by_the_user, MessageBoxIcon.Warning, 1500);
             return;
         }
@@ -447,16 +437,7 @@ internal partial class FormMain : Form
             if (MsgBox.ShowDialog(Properties.Resources.Do_you_want_to_overwrite1 + "\r\n" + Properties.Resources.Do_you_want_to_overwrite2,
                                 "TeldaZo", MessageBoxButtons.YesNo, MessageBoxIcon.Information) == DialogResult.No)
             {
-                buttonEnt.Visible = buttonEnt.Enabled;
-                buttonC.Visible = false;
-                SetButtonEjectSize();
-                labelFolder.Visible = true;
-                labelInf.Visible = false;
-                progressBar1.Visible = false;
-                buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
-                raltaLia1.Rows = 0;
-                raltaLia1.Draw();
-                _isMakeIso2 = false;
+                ResetAfterCancel();
                 FormInf.ShowDialog(Properties.Resources.The_process_has_been_cancelled, MessageBoxIcon.Warning, 1500);
                 return;
             }
@@ -480,18 +461,8 @@ internal partial class FormMain : Form
             f1.ShowDialog();
             if (string.IsNullOrEmpty(f1.StrKey))
             {
-                // An empty password counts as cancellation. The same UI reset as the finally
-                // blocks is done here because no job is started.
-                buttonEnt.Visible = buttonEnt.Enabled;
-                buttonC.Visible = false;
-                SetButtonEjectSize();
-                labelFolder.Visible = true;
-                labelInf.Visible = false;
-                progressBar1.Visible = false;
-                buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
-                raltaLia1.Rows = 0;
-                raltaLia1.Draw();
-                _isMakeIso2 = false;
+                // An empty password counts as cancellation; no job is started.
+                ResetAfterCancel();
                 FormInf.ShowDialog(Properties.Resources.Canceled_by_the_user, MessageBoxIcon.Warning, 1500);
                 return;
             }
@@ -503,6 +474,20 @@ internal partial class FormMain : Form
         {
             MakeZip(string.Empty);
         }
+    }
+
+    private void ResetAfterCancel()
+    {
+        buttonEnt.Visible = buttonEnt.Enabled;
+        buttonC.Visible = false;
+        SetButtonEjectSize();
+        labelFolder.Visible = true;
+        labelInf.Visible = false;
+        progressBar1.Visible = false;
+        buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
+        raltaLia1.Rows = 0;
+        raltaLia1.Draw();
+        _isMakeIso2 = false;
     }
 
     private async void MakeIso1()
