@@ -139,23 +139,26 @@ Partial Public Class RaltaLia
             If TextBoxEditer.Focused Then
                 Select Case e.KeyCode
                     Case Keys.C
+                        e.Handled = True
                         ' Copy with an empty selection does nothing, so whatever the clipboard
                         ' held before stays there.
                         If TextBoxEditer.SelectionLength > 0 Then
-                            System.Windows.Forms.Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
+                            System.Windows.Forms.Clipboard.SetDataObject(TextBoxEditer.SelectedText)
                         End If
                     Case Keys.X
+                        e.Handled = True
                         ' Cut with an empty selection changes neither the clipboard nor the text.
                         If TextBoxEditer.SelectionLength > 0 Then
                             ' Assigning Text moves the caret back to the start, so the caret is
                             ' saved first and put back afterwards. Without this, the caret would
                             ' jump to position 0 after every cut.
                             Dim Start As Integer = TextBoxEditer.SelectionStart
-                            System.Windows.Forms.Clipboard.SetData(DataFormats.Text, TextBoxEditer.SelectedText)
+                            System.Windows.Forms.Clipboard.SetDataObject(TextBoxEditer.SelectedText)
                             TextBoxEditer.Text = TextBoxEditer.Text.Remove(TextBoxEditer.SelectionStart, TextBoxEditer.SelectionLength)
                             TextBoxEditer.SelectionStart = Start
                         End If
                     Case Keys.V
+                        e.Handled = True
                         If TextBoxEditer.SelectionLength = 0 Then
                             ' With no selection the clipboard text goes in at the caret, and the
                             ' caret moves past it. For example, "abcd" with the caret at 2 and

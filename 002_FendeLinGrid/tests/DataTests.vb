@@ -108,7 +108,7 @@ Public Class DataTests
         a.Focusing.Paste(2, 0)
         Assert.Equal({"", "p", "q", "note"}, {a.Values(0, 0), a.Values(2, 0), a.Values(2, 1), a.Values.Comment(2, 0)})
         Assert.Equal(Color.Red.ToArgb, a.Cell(2, 1).BackColor.ToArgb)
-        Clipboard.SetText("1" & vbTab & "2" & vbCrLf & "3" & vbTab & "4" & vbCrLf)
+        Clipboard.SetDataObject("1" & vbTab & "2" & vbCrLf & "3" & vbTab & "4" & vbCrLf)
         b.Values.FromClipBoard(0, 0, False, True, False)
         Assert.Equal("1,2;3,4", b.Values.ToCSV(0, 0, 1, 1, ",").Replace(vbCrLf, ";"))
         b.Values.ToClipboard(0, 0, 1, 0)

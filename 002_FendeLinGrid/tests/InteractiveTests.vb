@@ -39,6 +39,14 @@ Public Class InteractiveTests
             If c.Focused Then Return c
             Return c.Controls.Cast(Of Control).Select(Function(x) FocusedIn(x)).FirstOrDefault(Function(x) x IsNot Nothing)
         End Function
+        ' A key pressed with Ctrl held down, on the keyboard (xdotool) while this window has the
+        ' input focus.
+        Sub PressWithCtrl(key As String)
+            For Each stroke In {"keydown ctrl", "key " & key, "keyup ctrl"}
+                Process.Start("xdotool", "windowfocus --sync " & FindForm().Handle.ToString() & " " & stroke).WaitForExit()
+                For i = 1 To 10 : Application.DoEvents() : Threading.Thread.Sleep(10) : Next
+            Next
+        End Sub
         ' The grid holds the keyboard focus, as after a click on it.
         Sub TakeFocus()
             Controls("TextBoxKeyPreview").Focus()
@@ -118,6 +126,39 @@ Public Class InteractiveTests
         g.TakeFocus()
         g.Type(Keys.Space, " "c)
         Assert.True(g.Focusing.EditerCheckBox.Checked)
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub AfterACopyInTheGridCtrlVPastesTextThatAnotherProgramCopied()
+        Dim g = Show()
+        g.Values(1, 1) = "a"
+        g.SetFocus(1, 1, False)
+        g.TakeFocus()
+        g.PressWithCtrl("c")
+        ' Another program (xclip) copies text and keeps the clipboard.
+        Dim xclip = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        Dim bytes = System.Text.Encoding.UTF8.GetBytes("p" & vbTab & "q" & vbCrLf & "Ñandú" & vbTab & "東京" & vbCrLf)
+        xclip.StandardInput.BaseStream.Write(bytes, 0, bytes.Length)
+        xclip.StandardInput.Close()
+        xclip.WaitForExit()
+        g.SetFocus(7, 2, False)
+        g.PressWithCtrl("v")
+        Assert.Equal({"p", "q", "Ñandú", "東京"}, {g.Values(7, 2), g.Values(7, 3), g.Values(8, 2), g.Values(8, 3)})
+        g.FindForm().Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub CtrlVInATextEditorInsertsTheClipboardTextOnce()
+        Dim g = Show()
+        g.Values(2, 2) = "Pear"
+        g.SetFocus(2, 2, False)
+        g.TakeFocus()
+        g.Type(Keys.F4)
+        g.Type(Keys.End)
+        Clipboard.SetDataObject("XY")
+        g.PressWithCtrl("v")
+        Assert.Equal("PearXY", g.Focusing.EditerTextBox.Text)
         g.FindForm().Dispose()
     End Sub
 

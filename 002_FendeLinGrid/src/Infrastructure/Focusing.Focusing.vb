@@ -3772,6 +3772,7 @@ Namespace Infrastructure
                             CutCopy(Me.Row1, Me.Col1, Me.Row2, Me.Col2, CutCopyRect.CutCopy.Cut)
                         Catch ex As Exception
                         End Try
+                        e.Handled = True
                     Case Keys.C
 
                         If Not UseKey_Ctrl_CA Then
@@ -3781,6 +3782,7 @@ Namespace Infrastructure
                             CutCopy(Me.Row1, Me.Col1, Me.Row2, Me.Col2, CutCopyRect.CutCopy.Copy)
                         Catch ex As Exception
                         End Try
+                        e.Handled = True
                     Case Keys.V
 
                         If Not UseKey_Ctrl_VA Then
@@ -3790,6 +3792,7 @@ Namespace Infrastructure
                             Paste(Me.Row1, Me.Col1, Me.Row2, Me.Col2)
                         Catch ex As Exception
                         End Try
+                        e.Handled = True
                     Case Keys.Up
                         If Not UseKey_Ctrl_UpA Then
                             GoTo ExitSub

@@ -259,7 +259,7 @@ Public Class KsClipboard
 	''' </summary>
 	''' <param name="strValue"></param>
 	Private Sub SetText(ByVal strValue As String)
-		Clipboard.SetData(DataFormats.UnicodeText, strValue)   '  Visual Basic originated
+		Clipboard.SetDataObject(strValue)   '  Visual Basic originated
 	End Sub
 	''' <summary>
 	''' クリップボードをクリアします。
@@ -267,7 +267,7 @@ Public Class KsClipboard
 	Friend Sub Clear()
 		' Clearing writes an empty string rather than emptying the clipboard, so ContainsText and
 		' FromClipBoard treat it as no text.
-		Clipboard.SetData(DataFormats.UnicodeText, String.Empty)
+		Clipboard.SetDataObject(String.Empty)
 	End Sub
 
 	''' <summary>
