@@ -1,3 +1,4 @@
+using System.Diagnostics;
 using System.IO.Compression;
 using System.Reflection;
 using System.Windows.Forms;
@@ -87,6 +88,28 @@ public class SettingsAndKeyTests : IDisposable
         string check = Convert.ToBase64String(Resources.ptest);
         Assert.Equal(check, new KsCrypt().Decrypt(ClassTeldaZo.C_Ks102.LastPwd, KsFunc.ToBytes(password)));
         Assert.NotEqual(check, new KsCrypt().Decrypt(ClassTeldaZo.C_Ks102.LastPwd, KsFunc.ToBytes("another password")));
+    }
+
+    [Fact]
+    public void CopiedKey_ReachesOtherPrograms_AndTheirTextCanStillBePasted()
+    {
+        using FormCreatedKey key = new() { NewKey = "0123456789abcdefghijklmnopqrstuv" };
+        key.Show();
+        ((Button)typeof(FormCreatedKey).GetField("buttonCopyToClipbord", Any).GetValue(key)).PerformClick();
+        using (Process read = Process.Start(new ProcessStartInfo("xclip", "-selection clipboard -o") { UseShellExecute = false, RedirectStandardOutput = true }))
+        {
+            while (!read.HasExited) Application.DoEvents(); // this process answers xclip's request
+            Assert.Equal("0123456789abcdefghijklmnopqrstuv", read.StandardOutput.ReadToEnd());
+        }
+
+        // Another program copies text and keeps the clipboard.
+        using (Process copy = Process.Start(new ProcessStartInfo("xclip", "-selection clipboard") { UseShellExecute = false, RedirectStandardInput = true }))
+        {
+            copy.StandardInput.Write("secret pw");
+            copy.StandardInput.Close();
+            copy.WaitForExit();
+        }
+        Assert.Equal("secret pw", Clipboard.GetText());
     }
 
     [Fact]

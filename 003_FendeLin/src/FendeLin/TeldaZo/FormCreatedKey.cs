@@ -36,7 +36,7 @@ public class FormCreatedKey : Form {
 
     private void buttonCopyToClipbord_Click(object? sender, EventArgs e) {
         buttonDefault.Focus();
-        Clipboard.SetText(textBoxKey.Text);
+        Clipboard.SetDataObject(textBoxKey.Text);
         FormInf.ShowDialog(this, Properties.Resources.Copied_to_Clipboard, MessageBoxIcon.Information, 1500);
     }
 
