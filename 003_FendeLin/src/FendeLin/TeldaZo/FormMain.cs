@@ -380,12 +380,12 @@ internal partial class FormMain : Form
 
         buttonDefault.Focus();
 
-        // No Make method runs on the early returns below, so ResetAfterCancel does the UI reset
-        // their finally blocks would do.
+        // No Make method runs on the early returns below, so each calls ResetForNextDrop itself, as
+        // the Make methods' finally blocks do.
         if (raltaLia1.Rows == 0)
         {
             FormInf.ShowDialog(Properties.Resources.Please_select_the_folder, MessageBoxIcon.Warning, 1500);
-            ResetAfterCancel();
+            ResetForNextDrop();
             FormInf.ShowDialog(Properties.Resources.Canceled_by_the_user, MessageBoxIcon.Warning, 1500);
             return;
         }
@@ -437,7 +437,7 @@ internal partial class FormMain : Form
             if (MsgBox.ShowDialog(Properties.Resources.Do_you_want_to_overwrite1 + "\r\n" + Properties.Resources.Do_you_want_to_overwrite2,
                                 "TeldaZo", MessageBoxButtons.YesNo, MessageBoxIcon.Information) == DialogResult.No)
             {
-                ResetAfterCancel();
+                ResetForNextDrop();
                 FormInf.ShowDialog(Properties.Resources.The_process_has_been_cancelled, MessageBoxIcon.Warning, 1500);
                 return;
             }
@@ -462,7 +462,7 @@ internal partial class FormMain : Form
             if (string.IsNullOrEmpty(f1.StrKey))
             {
                 // An empty password counts as cancellation; no job is started.
-                ResetAfterCancel();
+                ResetForNextDrop();
                 FormInf.ShowDialog(Properties.Resources.Canceled_by_the_user, MessageBoxIcon.Warning, 1500);
                 return;
             }
@@ -476,7 +476,7 @@ internal partial class FormMain : Form
         }
     }
 
-    private void ResetAfterCancel()
+    private void ResetForNextDrop()
     {
         buttonEnt.Visible = buttonEnt.Enabled;
         buttonC.Visible = false;
@@ -810,16 +810,7 @@ internal partial class FormMain : Form
         }
         finally
         {
-            buttonEnt.Visible = buttonEnt.Enabled;
-            buttonC.Visible = false;
-            SetButtonEjectSize();
-            labelFolder.Visible = true;
-            labelInf.Visible = false;
-            progressBar1.Visible = false;
-            buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
-            raltaLia1.Rows = 0;
-            raltaLia1.Draw();
-            _isMakeIso2 = false;
+            ResetForNextDrop();
             labelUpdateInf.Visible = KsUpdate.CheckUpdateInf();
             Application.DoEvents();
         }
@@ -963,16 +954,7 @@ internal partial class FormMain : Form
         }
         finally
         {
-            buttonEnt.Visible = buttonEnt.Enabled;
-            buttonC.Visible = false;
-            SetButtonEjectSize();
-            labelFolder.Visible = true;
-            labelInf.Visible = false;
-            progressBar1.Visible = false;
-            buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
-            raltaLia1.Rows = 0;
-            raltaLia1.Draw();
-            _isMakeIso2 = false;
+            ResetForNextDrop();
             labelUpdateInf.Visible = KsUpdate.CheckUpdateInf();
             Application.DoEvents();
         }
