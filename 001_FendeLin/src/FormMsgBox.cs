@@ -248,49 +248,51 @@ namespace FendeLin
             }
 
             //デフォルトボタン
+            bool button1Shown = Msg_Buttons == MessageBoxButtons.YesNoCancel || Msg_Buttons == MessageBoxButtons.AbortRetryIgnore;
+            bool button2Shown = Msg_Buttons != MessageBoxButtons.OK;
             if (Msg_DefaultButton == MessageBoxDefaultButton.Button1)
             {
-                if (button1.Visible)
+                if (button1Shown)
                 {
-                    this.button1.Focus();
+                    this.ActiveControl = this.button1;
                 }
-                else if (button2.Visible)
+                else if (button2Shown)
                 {
-                    this.button2.Focus();
+                    this.ActiveControl = this.button2;
                 }
-                else if (button3.Visible)
+                else
                 {
-                    this.button3.Focus();
+                    this.ActiveControl = this.button3;
                 }
             }
             else if (Msg_DefaultButton == MessageBoxDefaultButton.Button2)
             {
-                if (button1.Visible)
+                if (button1Shown)
                 {
-                    this.button2.Focus();
+                    this.ActiveControl = this.button2;
                 }
-                else if (button2.Visible)
+                else if (button2Shown)
                 {
-                    this.button3.Focus();
+                    this.ActiveControl = this.button3;
                 }
-                else if (button3.Visible)
+                else
                 {
-                    this.button3.Focus();
+                    this.ActiveControl = this.button3;
                 }
             }
             else if (Msg_DefaultButton == MessageBoxDefaultButton.Button3)
             {
-                if (button1.Visible)
+                if (button1Shown)
                 {
-                    this.button3.Focus();
+                    this.ActiveControl = this.button3;
                 }
-                else if (button2.Visible)
+                else if (button2Shown)
                 {
-                    this.button2.Focus();
+                    this.ActiveControl = this.button2;
                 }
-                else if (button3.Visible)
+                else
                 {
-                    this.button3.Focus();
+                    this.ActiveControl = this.button3;
                 }
             }
 
