@@ -251,6 +251,8 @@ namespace FendeLin.Crypt
             byte[] bytesFileInfo = Encrypt(bytesFileInfo0, bytesKey);
             byte[] iv = GetIvFromCryptBytes(bytesFileInfo);
 
+            if (bytesFileInfo.Length > 1024 - KsFunc.ToBytes($"{EncryptVersion}0000").Length)
+                throw new ApplicationException("ファイル名または付加メモが長すぎます。");
             string readFileLenS = EncryptVersion + (1024 - bytesFileInfo.Length).ToString("0000");
             byte[] ks240b = ResizeKey(KsFunc.ToBytes(readFileLenS), 1024 - bytesFileInfo.Length);
             File.WriteAllBytes(cryptFileFullName, KsFunc.ConcatBytes(ks240b, bytesFileInfo));
