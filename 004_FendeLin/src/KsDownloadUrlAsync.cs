@@ -30,7 +30,15 @@ internal class KsDownloadUrlAsync
 
         if (File.Exists(this.SaveFileName))
         {
-            File.Delete(this.SaveFileName);
+            try
+            {
+                File.Delete(this.SaveFileName);
+            }
+            catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+            {
+                this.CopyProgressInfo.OnFinished(false);
+                return;
+            }
         }
 
         // A fresh token source per download, so Cancel affects only the download in progress.
