@@ -21,6 +21,11 @@ internal static class KsDownloadUrlAsyncSub
             // of being buffered in memory first.
             var response = await httpClient.GetAsync(Url, HttpCompletionOption.ResponseHeadersRead);
 
+            if (!response.IsSuccessStatusCode)
+            {
+                return false;
+            }
+
             using (var fileStream = File.Create(SaveFileName))
             {
                 using (var httpStream = await response.Content.ReadAsStreamAsync())

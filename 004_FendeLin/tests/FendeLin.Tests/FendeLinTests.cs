@@ -126,6 +126,16 @@ public class FendeLinTests
 		Assert.True(complete);
 		Assert.Equal(data, File.ReadAllBytes(dl.SaveFileName));
 		Assert.Equal(30L, progress.Last());
+
+		// A not-found answer is a failed download: its error page is not saved as the file.
+		(http, url) = Serve(r => { r.StatusCode = 404; r.OutputStream.Write(data, 0, 100); r.Close(); });
+		dl.Url = url;
+		done.Reset();
+		dl.DownloadFileAsync();
+		Assert.True(done.Wait(20000));
+		http.Close();
+		Assert.False(complete);
+		Assert.False(File.Exists(dl.SaveFileName));
 	}
 
 	[Fact]
