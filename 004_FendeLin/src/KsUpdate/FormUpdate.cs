@@ -131,7 +131,17 @@ namespace FendeLin.KsUpdate
 
             if (File.Exists(SavedUpdateFileFullName))
             {
-                File.Delete(SavedUpdateFileFullName);
+                try
+                {
+                    File.Delete(SavedUpdateFileFullName);
+                }
+                catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
+                {
+                    ClassKsUpdate.C_KsLog.WriteLog(@"Update is failed: " + ex.Message, "", "");
+                    Close();
+                    Application.Exit();
+                    return;
+                }
             }
 
             LastPercent = 0;
