@@ -18,8 +18,8 @@ internal class CopyProgressInfo
             if (this.BytesTransferedA % (10 * 1024) == 0)
             {
                 // Reported in whole kilobytes: 20480 bytes gives 20.
-                this.ex2.FileLength = this.BytesTransferedA/ 1024;
-                this.OnProgress(this.ex2);
+                this.progressArgs.FileLength = this.BytesTransferedA/ 1024;
+                this.OnProgress(this.progressArgs);
             }
         }
     }
@@ -28,25 +28,25 @@ internal class CopyProgressInfo
     /// <summary>
     /// One args instance is reused for every event, so handlers should copy values they keep.
     /// </summary>
-    private DownloadFinishedEventArgs ex1 = new();
+    private DownloadFinishedEventArgs finishedArgs = new();
 
     internal void OnFinished(bool complete)
     {
         if (this.DownloadFinishedEvent != null)
         {
-            this.ex1.Complete = complete;
-            this.DownloadFinishedEvent(this, this.ex1);
+            this.finishedArgs.Complete = complete;
+            this.DownloadFinishedEvent(this, this.finishedArgs);
         }
     }
 
     internal event DownloadProgressEventHandler? DownloadProgressEvent;
-    private DownloadProgressEventArgs ex2 = new();
+    private DownloadProgressEventArgs progressArgs = new();
 
-    private void OnProgress(DownloadProgressEventArgs ex2)
+    private void OnProgress(DownloadProgressEventArgs e)
     {
         if (this.DownloadProgressEvent != null)
         {
-            this.DownloadProgressEvent(this, ex2);
+            this.DownloadProgressEvent(this, e);
         }
     }
 }

@@ -150,10 +150,10 @@ namespace FendeLin.TeldaZo
 
         private void FormEnv_Resize(object sender, EventArgs e)
         {
-            ResizeAja();
+            AdjustLayout();
         }
 
-        private void ResizeAja()
+        private void AdjustLayout()
         {
             // For example, with Width 600 and panel width 400 the panel's Left is (600-400)/2-20 =
             // 80. label_ja sits at 521 and label_en at 485, 36 pixels apart.
@@ -171,7 +171,7 @@ namespace FendeLin.TeldaZo
 
         private void FormEnv_Shown(object sender, EventArgs e)
         {
-            ResizeAja();
+            AdjustLayout();
         }
 
         /// <summary>

@@ -179,9 +179,9 @@ partial class FormMain
         this.Activated += new System.EventHandler(this.FormMain_Activated);
         this.FormClosed += new System.Windows.Forms.FormClosedEventHandler(this.FormMain_FormClosed);
         this.Load += new System.EventHandler(this.F_Main_Load);
-        this.Shown += new System.EventHandler(this.ResizeAja);
+        this.Shown += new System.EventHandler(this.AdjustLayout);
         this.KeyDown += new System.Windows.Forms.KeyEventHandler(this.FormMain_KeyDown);
-        this.Resize += new System.EventHandler(this.ResizeAja);
+        this.Resize += new System.EventHandler(this.AdjustLayout);
         this.ResumeLayout(false);
         this.PerformLayout();
     }

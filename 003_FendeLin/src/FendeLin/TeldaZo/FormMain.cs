@@ -1,5 +1,3 @@
-using System.Reflection;
-
 namespace FendeLin.TeldaZo;
 
 internal partial class FormMain : Form
@@ -56,8 +54,6 @@ internal partial class FormMain : Form
                 }
             }
         }
-
-        AssemblyName thisAssemblyName = Assembly.GetExecutingAssembly().GetName();
 
         // Parked off-screen so it can hold focus; every handler refocuses it so no visible button
         // keeps a focus mark.
@@ -133,7 +129,7 @@ internal partial class FormMain : Form
 
     private void IniRaltaLia1()
     {
-        // Initial height of 5 rows of 20 px plus 1 px, giving 101 px. ResizeAja replaces it with
+        // Initial height of 5 rows of 20 px plus 1 px, giving 101 px. AdjustLayout replaces it with
         // Height − 160 once the form is shown.
         raltaLia1.Height = 20 * 5 + 1;
 
@@ -522,8 +518,8 @@ internal partial class FormMain : Form
                 // Scrolls so the current row is the last visible one. For example, at the initial
                 // height of 101 px with 24 px rows, vRows is 4, so for row 5 TopRow becomes 2 and
                 // rows 2 to 5 are shown; early rows clamp to 0.
-                int n1 = i1 - vRows + 1;
-                raltaLia1.TopRow = n1 < 0 ? 0 : n1;
+                int topRow = i1 - vRows + 1;
+                raltaLia1.TopRow = topRow < 0 ? 0 : topRow;
 
                 // Row colours mean: yellow is in progress, cyan is done, and red is failed.
                 raltaLia1.get_Cell(i1, 0).BackColor = Color.Yellow;
@@ -692,8 +688,8 @@ internal partial class FormMain : Form
                 // ---------------------
                 // Adjusts rows to be displayed.
                 int vRows = (raltaLia1.Height / raltaLia1.DefaultCell.Height);
-                int n1 = i1 - vRows + 1;
-                raltaLia1.TopRow = n1 < 0 ? 0 : n1;
+                int topRow = i1 - vRows + 1;
+                raltaLia1.TopRow = topRow < 0 ? 0 : topRow;
 
                 raltaLia1.get_Cell(i1, 0).BackColor = Color.Yellow;
                 raltaLia1.Draw();
@@ -877,8 +873,8 @@ internal partial class FormMain : Form
                 // ---------------------
                 // Adjusts rows to be displayed.
                 int vRows = (raltaLia1.Height / raltaLia1.DefaultCell.Height);
-                int n1 = i1 - vRows + 1;
-                raltaLia1.TopRow = n1 < 0 ? 0 : n1;
+                int topRow = i1 - vRows + 1;
+                raltaLia1.TopRow = topRow < 0 ? 0 : topRow;
 
                 raltaLia1.get_Cell(i1, 0).BackColor = Color.Yellow;
                 raltaLia1.Draw();
@@ -887,9 +883,8 @@ internal partial class FormMain : Form
                 srcPath = raltaLia1.Values.get_ValueString(i1, 0);
                 destFile = raltaLia1.Values.get_Data(i1, 0);
 
-                // This binds to the string overload ShowProgress2(string), so ZIP/7z jobs report
-                // phase names rather than percentages; the bar stays hidden for them.
-                progress = new(ShowProgress2);
+                // ZIP/7z jobs report phase names rather than percentages; the bar stays hidden for them.
+                progress = new(ShowPhase);
 
                 // Only plain Zip uses the built-in MakeZip. Zip_7, EncZip_7, _7z and Enc7z all go
                 // through MakeZip2 with the 7-Zip path and the password, which is empty for
@@ -967,14 +962,14 @@ internal partial class FormMain : Form
         Application.DoEvents();
     }
 
-    private void ShowProgress2(string method)
+    private void ShowPhase(string phase)
     {
         // Only "Processing" and "Copying" show a status text; any other report hides the label.
-        if (method == "Processing")
+        if (phase == "Processing")
         {
             labelInf_Visible(Properties.Resources.Processing);
         }
-        else if (method == "Copying")
+        else if (phase == "Copying")
         {
             labelInf_Visible(Properties.Resources.Now_Loading);
         }
@@ -1270,12 +1265,11 @@ internal partial class FormMain : Form
     {
         // The eject button shares the bottom row with Enter/Cancel. It takes the small size (195
         // px) when either of those is in use, and the large size (323 px) otherwise.
-        bool l1 = buttonEnt.Enabled || buttonC.Visible;
-        buttonEject.Size = l1 ? buttonEjectSsize : buttonEjectLsize;
+        buttonEject.Size = buttonEnt.Enabled || buttonC.Visible ? buttonEjectSsize : buttonEjectLsize;
     }
 
     // ---------------------------------
-    private void ResizeAja()
+    private void AdjustLayout()
     {
         // Enforces a minimum of 469 × 190 px. At the minimum height the grid is 190 − 160 = 30 px,
         // which is room for one 24 px row.
@@ -1312,9 +1306,9 @@ internal partial class FormMain : Form
         Application.DoEvents();
     }
 
-    private void ResizeAja(object sender, EventArgs e)
+    private void AdjustLayout(object sender, EventArgs e)
     {
-        ResizeAja();
+        AdjustLayout();
     }
 
     // ------------------- 状態表示
@@ -1327,10 +1321,10 @@ internal partial class FormMain : Form
         buttonGridC.Visible = !ClassTeldaZo.C_Ks102.IsDirectCreate;
     }
 
-    private void labelInf_Visible(string massage)
+    private void labelInf_Visible(string message)
     {
         buttonGridC.Visible = false;
-        labelInf.Text = massage;
+        labelInf.Text = message;
         labelInf.Visible = true;
     }
 
