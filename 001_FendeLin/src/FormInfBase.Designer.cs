@@ -142,35 +142,35 @@ namespace FendeLin
         /// <param name="messageBoxIcon">The icon type that determines sound and color scheme.</param>
         private void SetColorAndSound2(System.Windows.Forms.MessageBoxIcon messageBoxIcon)
         {
-            string winDir = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Windows) + System.IO.Path.DirectorySeparatorChar + "Media" + System.IO.Path.DirectorySeparatorChar;
-            System.Media.SoundPlayer sDir = new();
+            string mediaDir = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Windows) + System.IO.Path.DirectorySeparatorChar + "Media" + System.IO.Path.DirectorySeparatorChar;
+            System.Media.SoundPlayer player = new();
             if (messageBoxIcon == System.Windows.Forms.MessageBoxIcon.Information)
             {
                 this.BackColor = System.Drawing.Color.Cyan;
-                sDir.SoundLocation = winDir + "Windows Background.wav";
+                player.SoundLocation = mediaDir + "Windows Background.wav";
             }
             else if (messageBoxIcon == System.Windows.Forms.MessageBoxIcon.Warning)
             {
                 this.BackColor = System.Drawing.Color.Yellow;
-                sDir.SoundLocation = winDir + "Windows Background.wav";
+                player.SoundLocation = mediaDir + "Windows Background.wav";
             }
             else if (messageBoxIcon == System.Windows.Forms.MessageBoxIcon.Question)
             {
                 this.BackColor = System.Drawing.Color.Yellow;
-                sDir.SoundLocation = winDir + "Windows Background.wav";
+                player.SoundLocation = mediaDir + "Windows Background.wav";
             }
             else if (messageBoxIcon == System.Windows.Forms.MessageBoxIcon.Error)
             {
                 this.BackColor = System.Drawing.Color.Red;
-                sDir.SoundLocation = winDir + "Windows Background.wav";
+                player.SoundLocation = mediaDir + "Windows Background.wav";
             }
             else if (messageBoxIcon == System.Windows.Forms.MessageBoxIcon.None)
             {
                 this.BackColor = System.Drawing.Color.Black;
-                sDir.SoundLocation = winDir + "Windows Background.wav";
+                player.SoundLocation = mediaDir + "Windows Background.wav";
             }
-            sDir.Play();
-            sDir.Dispose();
+            player.Play();
+            player.Dispose();
         }
 
         /// <summary>

@@ -306,7 +306,7 @@ namespace FendeLin
 
             // Without an owner the dialog is shown unowned and centred on the screen.
             if (this.Msg_Owner == null) _ = base.ShowDialog();
-            else _ = base.ShowDialog((IWin32Window)this.Msg_Owner);
+            else _ = base.ShowDialog(this.Msg_Owner);
             // Resets the inputs only after the dialog closes. The result and the checkbox state
             // are left for the caller to read.
             IniFormMessageBox();

@@ -175,8 +175,7 @@ public abstract class Ks102_base
 		}
 		catch (Exception e)
 		{
-			var excp = new ArgumentException("tableName が、不正です。", e);
-			throw excp;
+			throw new ArgumentException("tableName が、不正です。", e);
 		}
 
 		// Single quotes are doubled so a name containing one keeps the filter expression valid.
@@ -196,8 +195,7 @@ public abstract class Ks102_base
 			{
 				dv.Dispose();
 				dt.Dispose();
-				var excp = new ArgumentException("envName が、不正です。", envName);
-				throw excp;
+				throw new ArgumentException("envName が、不正です。", envName);
 			}
 		}
 
@@ -217,19 +215,19 @@ public abstract class Ks102_base
 	{
 		System.Data.DataView dv;
 		System.Data.DataTable dt;
-		var existTableName = false;
-		foreach (System.Data.DataTable tn in dataSet.Tables)
+		var tableExists = false;
+		foreach (System.Data.DataTable table in dataSet.Tables)
 		{
-			if (tn.TableName == tableName)
+			if (table.TableName == tableName)
 			{
-				existTableName = true;
+				tableExists = true;
 				break;
 			}
 		}
 
 		// With append true, missing tables and rows are created. With false, both must already
 		// exist.
-		if (!existTableName)
+		if (!tableExists)
 		{
 			if (append == false)
 			{

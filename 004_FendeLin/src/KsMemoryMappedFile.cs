@@ -57,16 +57,16 @@ public class KsMemoryMappedFile : IDisposable
 		// 文字配列へ変換
 		//--------------------
 
-		char[] wkb = value.ToCharArray();
+		char[] chars = value.ToCharArray();
 
 		// Longer strings are cut and shorter ones padded with '\0' to exactly _capacity chars, so
 		// each write replaces all earlier content.
-		Array.Resize(ref wkb, _capacity);
+		Array.Resize(ref chars, _capacity);
 
 		//--------------------
 		// 共有メモリへ書込み
 		//--------------------
-		_memoryMappedViewAccessor.WriteArray(0, wkb, 0, wkb.Length);
+		_memoryMappedViewAccessor.WriteArray(0, chars, 0, chars.Length);
 	}
 
 	public string Read()

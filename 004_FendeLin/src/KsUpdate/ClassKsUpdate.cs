@@ -55,7 +55,7 @@ internal class ClassKsUpdate
 		// Updateのパス
 		EnvPath = KsFunc.WithOutQuote(KsFunc.NVL<string>(CommandArgs.Length > 1 ? CommandArgs[1] : null, string.Empty), '\"');
 		// URL。自動合場合はフラグ
-		var UrlOrCheckBox = KsFunc.WithOutQuote(KsFunc.NVL<string>(CommandArgs.Length > 2 ? CommandArgs[2] : null, string.Empty), '\"');
+		var UrlOrInstalledAutomatically = KsFunc.WithOutQuote(KsFunc.NVL<string>(CommandArgs.Length > 2 ? CommandArgs[2] : null, string.Empty), '\"');
 
 		// Argument 0 is the mode and argument 1 the settings folder. Argument 2 is the URL or the
 		// auto-install flag. Missing arguments become empty. Other modes leave Url and
@@ -64,7 +64,7 @@ internal class ClassKsUpdate
 		{
 			case "ExecDownloadInf":
 				// URL
-				Url = UrlOrCheckBox;
+				Url = UrlOrInstalledAutomatically;
 				// 自動インストールではない
 				InstalledAutomatically = false;
 				break;
@@ -74,7 +74,7 @@ internal class ClassKsUpdate
 				Url = string.Empty;
 
 				// 自動インストール
-				if (UrlOrCheckBox == "true")
+				if (UrlOrInstalledAutomatically == "true")
 				{
 					// Only the exact lowercase text "true" turns on automatic install.
 					InstalledAutomatically = true;

@@ -28,7 +28,7 @@ namespace FendeLin.KsUpdate
 
         private int LastPercent = 0;
 
-        private string StrInfo1;
+        private string DownloadingText;
 
         public FormUpdate()
         {
@@ -40,13 +40,13 @@ namespace FendeLin.KsUpdate
 
             if (CurCulture.Parent.Name.StartsWith("ja"))
             {
-                StrInfo1 = "ダウンロード中...";
+                DownloadingText = "ダウンロード中...";
             }
             else
             {
-                StrInfo1 = "Downloading...";
+                DownloadingText = "Downloading...";
             }
-            label1.Text = StrInfo1;
+            label1.Text = DownloadingText;
 
             progressBar1.Value = 0;
             progressBar1.Minimum = 0;
@@ -65,7 +65,7 @@ namespace FendeLin.KsUpdate
             if (LastPercent != DlPercent)
             {
                 LastPercent = DlPercent;
-                label1.Text = StrInfo1 + " " + DlPercent.ToString() + "%";
+                label1.Text = DownloadingText + " " + DlPercent.ToString() + "%";
                 progressBar1.Value = DlPercent;
                 Application.DoEvents();
             }
@@ -101,7 +101,7 @@ namespace FendeLin.KsUpdate
             ClassKsUpdate.C_KsLog.WriteLog(@"Process Start For Update: " + SavedUpdateFileFullName, "", "");
         }
 
-        private void FormMain_Shown(object sender, EventArgs e)
+        private void FormUpdate_Shown(object sender, EventArgs e)
         {
             GetUpdateFileName();
             if (!ClassKsUpdate.InstalledAutomatically)
@@ -288,7 +288,7 @@ namespace FendeLin.KsUpdate
             Name = "FormUpdate";
             StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             Text = "FormMain";
-            Shown += new System.EventHandler(FormMain_Shown);
+            Shown += new System.EventHandler(FormUpdate_Shown);
             ResumeLayout(false);
             PerformLayout();
         }

@@ -69,7 +69,7 @@ static class Program
 				{
 					// The box comes first. If the folder is missing, the log write then fails
 					// silently, so only the box reports it.
-					ErrorHandling1("EnvPath does not Exists.");
+					ShowErrorAndLog("EnvPath does not Exists.");
 
 					Application.Exit();
 					return;
@@ -85,7 +85,7 @@ static class Program
 				// 設定情報保存フォルダ存在チェック
 				if (Directory.Exists(ClassKsUpdate.EnvPath) == false)
 				{
-					ErrorHandling1("EnvPath does not Exists.");
+					ShowErrorAndLog("EnvPath does not Exists.");
 
 					Application.Exit();
 					return;
@@ -99,7 +99,7 @@ static class Program
 
 			default:
 				// An empty or unknown first argument ends here without opening a form.
-				ErrorHandling1("Illegal Command.");
+				ShowErrorAndLog("Illegal Command.");
 
 				Application.Exit();
 				return;
@@ -108,7 +108,7 @@ static class Program
 
 	#region メソッド
 
-	private static void ErrorHandling1(string message)
+	private static void ShowErrorAndLog(string message)
 	{
 		var messageBld = new StringBuilder();
 		messageBld.Clear();

@@ -60,10 +60,10 @@ namespace FendeLin.Crypt
             br.Dispose();
             try
             {
-                byte[] ks240b = KsFunc.ToBytes(EncryptVersion);
-                for (int i = 0; i < ks240b.Length; i++)
+                byte[] versionBytes = KsFunc.ToBytes(EncryptVersion);
+                for (int i = 0; i < versionBytes.Length; i++)
                 {
-                    if (bytes[i] != ks240b[i])
+                    if (bytes[i] != versionBytes[i])
                     {
                         retVal.FileName = "*NotCryptFile";
                         return retVal;
@@ -152,29 +152,29 @@ namespace FendeLin.Crypt
             FileStream fileStreamIn = new FileStream(cryptFileFullName, FileMode.Open, FileAccess.Read);
             fileStreamIn.Position = 1024L;
 
-            BinaryReader deCBR = CreateDecryptBinaryReader(fileStreamIn, bytesKey, iv);
+            BinaryReader decryptReader = CreateDecryptBinaryReader(fileStreamIn, bytesKey, iv);
 
             if (overwrite == false) outputFileFullName = KsFunc.CreateNewFileName(outputFileFullName);
-            BinaryWriter br = new BinaryWriter(new FileStream(outputFileFullName, FileMode.Create, FileAccess.Write));
+            BinaryWriter bw = new BinaryWriter(new FileStream(outputFileFullName, FileMode.Create, FileAccess.Write));
 
             do
             {
                 if (fileLen < 1024L)
                 {
-                    br.Write(deCBR.ReadBytes(Convert.ToInt32(fileLen)));
+                    bw.Write(decryptReader.ReadBytes(Convert.ToInt32(fileLen)));
                     break;
                 }
-                else { br.Write(deCBR.ReadBytes(1024)); }
+                else { bw.Write(decryptReader.ReadBytes(1024)); }
                 fileLen -= 1024L;
                 pe.FileLength = fileLen;
                 pe.Cancel = false;
                 OnProgressCrypt(pe);
             } while (pe.Cancel == false);
 
-            deCBR.Close();
-            br.Close();
-            deCBR.Dispose();
-            br.Dispose();
+            decryptReader.Close();
+            bw.Close();
+            decryptReader.Dispose();
+            bw.Dispose();
             FileInfo fiOut = new FileInfo(outputFileFullName);
             fiOut.LastWriteTime = inf.LastWriteTime;
             fiOut.LastAccessTime = inf.LastAccessTime;
@@ -254,14 +254,13 @@ namespace FendeLin.Crypt
             if (bytesFileInfo.Length > 1024 - KsFunc.ToBytes($"{EncryptVersion}0000").Length)
                 throw new ApplicationException("ファイル名または付加メモが長すぎます。");
             string readFileLenS = EncryptVersion + (1024 - bytesFileInfo.Length).ToString("0000");
-            byte[] ks240b = ResizeKey(KsFunc.ToBytes(readFileLenS), 1024 - bytesFileInfo.Length);
-            File.WriteAllBytes(cryptFileFullName, KsFunc.ConcatBytes(ks240b, bytesFileInfo));
-            byte[] key = bytesKey;
+            byte[] headerBytes = ResizeKey(KsFunc.ToBytes(readFileLenS), 1024 - bytesFileInfo.Length);
+            File.WriteAllBytes(cryptFileFullName, KsFunc.ConcatBytes(headerBytes, bytesFileInfo));
             Int64 fileLen = fi.Length;
             //ファイルにストリーム
             BinaryReader br = new BinaryReader(new FileStream(inputFileFullName, FileMode.Open, FileAccess.Read));
 
-            BinaryWriter bw = CreateEncryptBinaryWriter(cryptFileFullName, key, iv, FileMode.Append);
+            BinaryWriter bw = CreateEncryptBinaryWriter(cryptFileFullName, bytesKey, iv, FileMode.Append);
 
             do
             {
@@ -345,10 +344,10 @@ namespace FendeLin.Crypt
             aes.KeySize = 256;
             aes.Key = ResizeKey(key, aes.KeySize / 8);
             aes.IV = iv;
-            ICryptoTransform oneObj = aes.CreateDecryptor();
+            ICryptoTransform transform = aes.CreateDecryptor();
             try
             {
-                return oneObj.TransformFinalBlock(encrybyte, 0, encrybyte.Length);
+                return transform.TransformFinalBlock(encrybyte, 0, encrybyte.Length);
             }
             catch (Exception)
             {
@@ -371,10 +370,10 @@ namespace FendeLin.Crypt
             aes.KeySize = 256;
             aes.Key = ResizeKey(key, aes.KeySize / 8);
             aes.GenerateIV();
-            ICryptoTransform oneObj = aes.CreateEncryptor();
+            ICryptoTransform transform = aes.CreateEncryptor();
             try
             {
-                byte[] cryptBytes = oneObj.TransformFinalBlock(plainBytes, 0, plainBytes.Length);
+                byte[] cryptBytes = transform.TransformFinalBlock(plainBytes, 0, plainBytes.Length);
                 return KsFunc.ConcatBytes(aes.IV, cryptBytes);
             }
             catch (Exception)
@@ -386,19 +385,19 @@ namespace FendeLin.Crypt
         /// <summary>バイト配列のバイト数を指定した数に変更する。</summary>
         private byte[] ResizeKey(byte[] key, int newByteSize)
         {
-            byte[] newkKey = new byte[newByteSize];
+            byte[] newKey = new byte[newByteSize];
             if (key.Length < newByteSize)
             {
                 for (int i = 0; i < key.Length; i++)
                 {
-                    newkKey[i] = key[i];
+                    newKey[i] = key[i];
                 }
             }
             else if (key.Length > newByteSize)
             {
                 for (int i = 0; i < newByteSize; i++)
                 {
-                    newkKey[i] = key[i];
+                    newKey[i] = key[i];
                 }
             }
             else
@@ -406,7 +405,7 @@ namespace FendeLin.Crypt
                 return key;
             }
 
-            return newkKey;
+            return newKey;
         }
     }
 }

@@ -114,16 +114,16 @@ namespace FendeLin.TeldaZo
 
         private void SetCultureColor(string culture)
         {
-            Color forecolor = ClassTeldaZo.C_Theme.PositionColor;
+            Color positionColor = ClassTeldaZo.C_Theme.PositionColor;
             // Any culture other than "ja" highlights the English label.
             if (culture == "ja")
             {
                 label_en.BackColor = Color.Transparent;
-                label_ja.BackColor = forecolor;
+                label_ja.BackColor = positionColor;
             }
             else
             {
-                label_en.BackColor = forecolor;
+                label_en.BackColor = positionColor;
                 label_ja.BackColor = Color.Transparent;
             }
         }
