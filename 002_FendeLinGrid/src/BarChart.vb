@@ -26,7 +26,7 @@ Public Class BarChart
                     FontFamily.GenericSansSerif,
                     9)
 
-    ''' <summary>Gets or sets the bar char text's font. The default is the GenericSanceSerif font (9pt).</summary>
+    ''' <summary>Gets or sets the bar char text's font. The default is the GenericSansSerif font (9pt).</summary>
     Public Property Font As Font
         Get
             Return FontA

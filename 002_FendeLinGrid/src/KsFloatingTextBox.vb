@@ -23,7 +23,7 @@ Public Class KsFloatingTextBox
     ''' <summary>枠と内部の高枠までの幅</summary>
     Private BorderAreaWidthA As Integer = 10
     ''' <summary>枠と内部の高枠までのビットマップ</summary>
-    Private Bitmap_A As Image
+    Private DotTileBitmap As Image
     ''' <summary>枠と内部の高枠をドットで描画するか</summary>
     Private IsDotA As Boolean = True
     ''' <summary>マウスの左ボタンが押された位置の座標</summary>
@@ -31,9 +31,9 @@ Public Class KsFloatingTextBox
     ''' <summary>マウスカーソルの座標</summary>
     Private MousePositionA As Point
     ''' <summary>ハンドルのRectangle</summary>
-    Private RC2(8) As System.Drawing.Rectangle
+    Private HandleRects(8) As System.Drawing.Rectangle
     ''' <summary>
-    ''' Index into RC2 of the part under the cursor: 0 to 7 are the resize handles clockwise from
+    ''' Index into HandleRects of the part under the cursor: 0 to 7 are the resize handles clockwise from
     ''' top-left, 8 is the close button, and -1 means none, so a drag moves the control.
     ''' </summary>
     Private MouseRectPositionA As Integer
@@ -173,10 +173,10 @@ Public Class KsFloatingTextBox
         ' 閉じるボタンが押された時だけ非表示にする
 
         MouseDownPositionA = PointToClient(MousePosition)
-        ' Until Draw has placed the close button, RC2(8) is an empty rectangle, so Top <= Y <
+        ' Until Draw has placed the close button, HandleRects(8) is an empty rectangle, so Top <= Y <
         ' Bottom cannot hold and no click hides the control.
-        If RC2(8).Top <= MouseDownPositionA.Y AndAlso RC2(8).Bottom > MouseDownPositionA.Y AndAlso
-            RC2(8).Left <= MouseDownPositionA.X AndAlso RC2(8).Right > MouseDownPositionA.X Then
+        If HandleRects(8).Top <= MouseDownPositionA.Y AndAlso HandleRects(8).Bottom > MouseDownPositionA.Y AndAlso
+            HandleRects(8).Left <= MouseDownPositionA.X AndAlso HandleRects(8).Right > MouseDownPositionA.X Then
 
             ' 図形をリサイズしない
             IsResizeing = False
@@ -227,8 +227,8 @@ Public Class KsFloatingTextBox
             For I = 0 To 8
                 ' This is a half-open test, like Rectangle.Contains. Later indices win if parts
                 ' overlap, so the close button, checked last, takes priority.
-                If RC2(I).Top <= MousePositionA.Y AndAlso RC2(I).Bottom > MousePositionA.Y AndAlso
-                    RC2(I).Left <= MousePositionA.X AndAlso RC2(I).Right > MousePositionA.X Then
+                If HandleRects(I).Top <= MousePositionA.Y AndAlso HandleRects(I).Bottom > MousePositionA.Y AndAlso
+                    HandleRects(I).Left <= MousePositionA.X AndAlso HandleRects(I).Right > MousePositionA.X Then
 
                     MouseRectPositionA = I
 
@@ -368,7 +368,7 @@ Public Class KsFloatingTextBox
         ' Without focus nothing is drawn, so the control shows only the collapsed text box.
         If Not TextBox1.Focused Then Return
 
-        Dim G2 As Graphics = CreateGraphics()
+        Dim ControlGraphics As Graphics = CreateGraphics()
 
         Dim Pen As New Pen(BorderColorA, BorderWidthA)
         ' This keeps the whole pen stroke inside the client area. Width 1 gives 0.5 + 1 = 1.5;
@@ -377,7 +377,7 @@ Public Class KsFloatingTextBox
         Dim rect As RectangleF = New RectangleF(offset, offset, Width - offset * 2, Height - offset * 2)
         Dim brush As Brush = New SolidBrush(BorderAreaColorA)
 
-        FillRoundedRectangle(G2, Pen, brush, rect, RadiusA)
+        FillRoundedRectangle(ControlGraphics, Pen, brush, rect, RadiusA)
 
         ' This re-lays out the text box for the current size before the handles are placed around
         ' it.
@@ -389,47 +389,47 @@ Public Class KsFloatingTextBox
         ' ハンドルの描画
 
         '【左上】
-        RC2(0) = New Rectangle(TextBox1.Left - 8, TextBox1.Top - 8, 7, 7)
+        HandleRects(0) = New Rectangle(TextBox1.Left - 8, TextBox1.Top - 8, 7, 7)
         ' Handles are 7x7. On the left and top they start 8 px outside the text box, and on the
         ' right and bottom they start at its edge. BorderAreaWidthA must be at least 8 for them to
         ' lie inside the control.
-        G2.DrawEllipse(Pens.Black, RC2(0))
-        G2.FillEllipse(Brushes.White, RC2(0))
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(0))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(0))
 
         '【上中央】
-        RC2(1) = New Rectangle(CInt(TextBox1.Left + (TextBox1.Width - 7) / 2), TextBox1.Top - 8, 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(1))
-        G2.FillEllipse(Brushes.White, RC2(1))
+        HandleRects(1) = New Rectangle(CInt(TextBox1.Left + (TextBox1.Width - 7) / 2), TextBox1.Top - 8, 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(1))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(1))
 
         '【右上】
-        RC2(2) = New Rectangle(TextBox1.Right, TextBox1.Top - 8, 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(2))
-        G2.FillEllipse(Brushes.White, RC2(2))
+        HandleRects(2) = New Rectangle(TextBox1.Right, TextBox1.Top - 8, 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(2))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(2))
 
         '【右中央】
-        RC2(3) = New Rectangle(TextBox1.Right, CInt(TextBox1.Top + (TextBox1.Height - 7) / 2), 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(3))
-        G2.FillEllipse(Brushes.White, RC2(3))
+        HandleRects(3) = New Rectangle(TextBox1.Right, CInt(TextBox1.Top + (TextBox1.Height - 7) / 2), 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(3))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(3))
 
         '【右下】
-        RC2(4) = New Rectangle(TextBox1.Right, TextBox1.Bottom, 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(4))
-        G2.FillEllipse(Brushes.White, RC2(4))
+        HandleRects(4) = New Rectangle(TextBox1.Right, TextBox1.Bottom, 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(4))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(4))
 
         '【下中央】
-        RC2(5) = New Rectangle(CInt(TextBox1.Left + (TextBox1.Width - 7) / 2), TextBox1.Bottom, 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(5))
-        G2.FillEllipse(Brushes.White, RC2(5))
+        HandleRects(5) = New Rectangle(CInt(TextBox1.Left + (TextBox1.Width - 7) / 2), TextBox1.Bottom, 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(5))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(5))
 
         '【左下】
-        RC2(6) = New Rectangle(TextBox1.Left - 8, TextBox1.Bottom, 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(6))
-        G2.FillEllipse(Brushes.White, RC2(6))
+        HandleRects(6) = New Rectangle(TextBox1.Left - 8, TextBox1.Bottom, 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(6))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(6))
 
         '【中央左】
-        RC2(7) = New Rectangle(TextBox1.Left - 8, CInt(TextBox1.Top + (TextBox1.Height - 7) / 2), 7, 7)
-        G2.DrawEllipse(Pens.Black, RC2(7))
-        G2.FillEllipse(Brushes.White, RC2(7))
+        HandleRects(7) = New Rectangle(TextBox1.Left - 8, CInt(TextBox1.Top + (TextBox1.Height - 7) / 2), 7, 7)
+        ControlGraphics.DrawEllipse(Pens.Black, HandleRects(7))
+        ControlGraphics.FillEllipse(Brushes.White, HandleRects(7))
 
         '【閉じるボタン】
 
@@ -439,16 +439,16 @@ Public Class KsFloatingTextBox
 
             ' The button is drawn in the top border strip. Width 337 and BorderAreaWidthA 10 give
             ' (307,1,8,8), which ends above the text box top at 10.
-            RC2(8) = New Rectangle(Width - BorderAreaWidthA * 3, 1, BorderAreaWidthA - 2, BorderAreaWidthA - 2)
+            HandleRects(8) = New Rectangle(Width - BorderAreaWidthA * 3, 1, BorderAreaWidthA - 2, BorderAreaWidthA - 2)
 
-            G2.FillRectangle(Brushes.Red, RC2(8))
+            ControlGraphics.FillRectangle(Brushes.Red, HandleRects(8))
 
-            G2.DrawLine(Pen2, RC2(8).X + 1, RC2(8).Y + 1, RC2(8).Right - 2, RC2(8).Bottom - 2)
-            G2.DrawLine(Pen2, RC2(8).X + 1, RC2(8).Bottom - 2, RC2(8).Right - 2, RC2(8).Y + 1)
+            ControlGraphics.DrawLine(Pen2, HandleRects(8).X + 1, HandleRects(8).Y + 1, HandleRects(8).Right - 2, HandleRects(8).Bottom - 2)
+            ControlGraphics.DrawLine(Pen2, HandleRects(8).X + 1, HandleRects(8).Bottom - 2, HandleRects(8).Right - 2, HandleRects(8).Y + 1)
         End If
 
         ' The Graphics comes from CreateGraphics and is disposed here.
-        G2.Dispose()
+        ControlGraphics.Dispose()
     End Sub
 
     Private Sub FillRoundedRectangle(ByVal graphics As Graphics, ByVal pen As Pen, ByVal backBrush As Brush, ByVal rect As RectangleF, ByVal radius As Single)
@@ -461,13 +461,13 @@ Public Class KsFloatingTextBox
         }
         ' RadiusA is passed as the arc's bounding width and height, so each corner is a quarter
         ' circle of radius RadiusA/2. The default 10 gives 5 px.
-        Path.AddArc(CSng(rect.Right - radius), CSng(rect.Top), CSng(radius), CSng(radius), 270, 90)
-        Path.AddArc(CSng(rect.Right - radius), CSng(rect.Bottom - radius), CSng(radius), CSng(radius), 0, 90)
-        Path.AddArc(CSng(rect.Left), CSng(rect.Bottom - radius), CSng(radius), CSng(radius), 90, 90)
-        Path.AddArc(CSng(rect.Left), CSng(rect.Top), CSng(radius), CSng(radius), 180, 90)
+        Path.AddArc(rect.Right - radius, rect.Top, radius, radius, 270, 90)
+        Path.AddArc(rect.Right - radius, rect.Bottom - radius, radius, radius, 0, 90)
+        Path.AddArc(rect.Left, rect.Bottom - radius, radius, radius, 90, 90)
+        Path.AddArc(rect.Left, rect.Top, radius, radius, 180, 90)
         ' This repeats the first arc. The line joining it from the fourth arc forms the top edge,
         ' which the path would otherwise lack because it is never closed.
-        Path.AddArc(CSng(rect.Right - radius), CSng(rect.Top), CSng(radius), CSng(radius), 270, 90)
+        Path.AddArc(rect.Right - radius, rect.Top, radius, radius, 270, 90)
         graphics.DrawPath(pen, Path)
         graphics.FillPath(backBrush, Path)
         If IsDotA Then
@@ -475,11 +475,11 @@ Public Class KsFloatingTextBox
             ' A 3x3 tile with one set pixel gives one dot per 3x3 cell over the border area, drawn
             ' on top of the fill.
             CreateBitMap()
-            Dim B1 As New TextureBrush(Bitmap_A) With {
+            Dim DotBrush As New TextureBrush(DotTileBitmap) With {
                 .WrapMode = WrapMode.Tile
             }
 
-            graphics.FillPath(B1, Path)
+            graphics.FillPath(DotBrush, Path)
         End If
         ' Restores the caller's modes so that later drawing on the same Graphics is not affected.
         graphics.SmoothingMode = OriginalSmoothingMode
@@ -490,8 +490,8 @@ Public Class KsFloatingTextBox
     Private Sub CreateBitMap()
         Dim Pen As New Pen(DotColorA, 1)
         Dim G As Graphics
-        Bitmap_A = New Bitmap(3, 3, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-        G = Graphics.FromImage(Bitmap_A)
+        DotTileBitmap = New Bitmap(3, 3, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+        G = Graphics.FromImage(DotTileBitmap)
         ' Marks only the top-left pixel; the rest of the tile stays transparent.
         G.DrawLine(Pen, 0, 0, 0.5F, 0.5F)
         G.Dispose()

@@ -89,7 +89,7 @@ Public Class KsYearCalendar
      .Values.Data(4, 0) = "10"
      .Values.Data(4, 2) = "11"
      .Values.Data(4, 4) = "12"
-     AjaSize()
+     AdjustSize()
    End With
 
  End Sub
@@ -127,7 +127,7 @@ Public Class KsYearCalendar
    End Get
    Set
      RaltaLia1.DefaultCell.BackColor = Value
-     RaltaLiaBackColorC()
+     ResetCellBackColors()
    End Set
  End Property
  Public Property Value() As Date
@@ -152,7 +152,7 @@ Public Class KsYearCalendar
      With RaltaLia1
        ' This runs after dateA is set, so the old month's cell is reset and the new one is left
        ' for the Select below.
-       RaltaLiaBackColorC()
+       ResetCellBackColors()
        .Values.ValueString(0, 1) = dateA.Year & "年"
        Select Case dateA.Month
          Case 1
@@ -191,24 +191,24 @@ Public Class KsYearCalendar
  ''' <summary>
  ''' Resets every cell except the selected month to the default color, clearing hover highlight.
  ''' </summary>
- Private Sub RaltaLiaBackColorC()
+ Private Sub ResetCellBackColors()
    Try
      With RaltaLia1
-       Sub_RaltaLiaBackColorC(0, 0)
-       Sub_RaltaLiaBackColorC(0, 1)
-       Sub_RaltaLiaBackColorC(0, 5)
-       Sub_RaltaLiaBackColorC(1, 0)
-       Sub_RaltaLiaBackColorC(1, 2)
-       Sub_RaltaLiaBackColorC(1, 4)
-       Sub_RaltaLiaBackColorC(2, 0)
-       Sub_RaltaLiaBackColorC(2, 2)
-       Sub_RaltaLiaBackColorC(2, 4)
-       Sub_RaltaLiaBackColorC(3, 0)
-       Sub_RaltaLiaBackColorC(3, 2)
-       Sub_RaltaLiaBackColorC(3, 4)
-       Sub_RaltaLiaBackColorC(4, 0)
-       Sub_RaltaLiaBackColorC(4, 2)
-       Sub_RaltaLiaBackColorC(4, 4)
+       ResetCellBackColor(0, 0)
+       ResetCellBackColor(0, 1)
+       ResetCellBackColor(0, 5)
+       ResetCellBackColor(1, 0)
+       ResetCellBackColor(1, 2)
+       ResetCellBackColor(1, 4)
+       ResetCellBackColor(2, 0)
+       ResetCellBackColor(2, 2)
+       ResetCellBackColor(2, 4)
+       ResetCellBackColor(3, 0)
+       ResetCellBackColor(3, 2)
+       ResetCellBackColor(3, 4)
+       ResetCellBackColor(4, 0)
+       ResetCellBackColor(4, 2)
+       ResetCellBackColor(4, 4)
        .Draw()
      End With
    Catch ex As Exception
@@ -216,7 +216,7 @@ Public Class KsYearCalendar
    End Try
 
  End Sub
- Private Sub Sub_RaltaLiaBackColorC(ByVal row As Integer, ByVal col As Integer)
+ Private Sub ResetCellBackColor(ByVal row As Integer, ByVal col As Integer)
    With RaltaLia1
      If CType(.Values.Data(row, col), Integer) <> dateA.Month Then
        .Cell(row, col).BackColor = .DefaultCell.BackColor
@@ -240,13 +240,13 @@ Public Class KsYearCalendar
  ''' </summary>
  Private Sub KsYearCalendar_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave, RaltaLia1.MouseLeave
    With RaltaLia1
-     RaltaLiaBackColorC()
+     ResetCellBackColors()
      .Draw()
    End With
  End Sub
 
  Private Sub KsYearCalendar_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Resize
-   AjaSize()
+   AdjustSize()
  End Sub
 #End Region
 #Region "Method"
@@ -254,7 +254,7 @@ Public Class KsYearCalendar
  ''' Rows and columns share the grid equally. For example, at 258x234 the grid is 257x233, rows get
  ''' CInt(229/5)=46 and columns CInt(253/6)=42.
  ''' </summary>
- Private Sub AjaSize()
+ Private Sub AdjustSize()
    With RaltaLia1
      .Top = 1
      .Left = 1
@@ -316,7 +316,7 @@ Public Class KsYearCalendar
  Private Sub RaltaLia1_MouseMoveCell(ByVal sender As Object, ByVal e As FendeLin.Grid.CellEventArgs) Handles RaltaLia1.MouseMoveCell
    With RaltaLia1
      If e.NewRow >= 0 AndAlso e.NewCol >= 0 Then
-       RaltaLiaBackColorC()
+       ResetCellBackColors()
        ' The year label is never highlighted. The selected month keeps SelectedColor.
        If e.NewRow = 0 And e.NewCol = 1 Then
 
@@ -324,7 +324,7 @@ Public Class KsYearCalendar
          .Cell(e.NewRow, e.NewCol).BackColor = mouseOverColorA
        End If
      Else
-       RaltaLiaBackColorC()
+       ResetCellBackColors()
      End If
      .Draw()
    End With

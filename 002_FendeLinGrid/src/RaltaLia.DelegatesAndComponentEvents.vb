@@ -98,7 +98,7 @@ Partial Public Class RaltaLia
     ''' </summary>
     Friend Sub OnContextMenuStrip_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim e2 As New ContextMenuStripClickEventArgs(Me)
-        Dim TSMIA As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
+        Dim ClickedItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         e2.CellArea.Row1 = FocusingA.IndexForPos.Row1
         e2.CellArea.Col1 = FocusingA.IndexForPos.Col1
         ' If the bottom-right focused cell is merged, the reported area ends at that merge's
@@ -112,8 +112,8 @@ Partial Public Class RaltaLia
             e2.CellArea.Col2 = FocusingA.IndexForPos.Col2
         End If
         ' Name selects the built-in action below. Text is only passed on to the host.
-        e2.Name = TSMIA.Name
-        e2.Text = TSMIA.Text
+        e2.Name = ClickedItem.Name
+        e2.Text = ClickedItem.Text
         ' CancelA is reset here, so only a host handler can stop the built-in action.
         e2.CanCancelA = True
         e2.CancelA = False
@@ -121,7 +121,7 @@ Partial Public Class RaltaLia
         If e2.CancelA Then Exit Sub
 
         ' Items whose Name matches no case here only raise the event.
-        Select Case TSMIA.Name
+        Select Case ClickedItem.Name
             Case "Adjust"
                 DrawingA.WidthAdjust()
             Case "Cut"

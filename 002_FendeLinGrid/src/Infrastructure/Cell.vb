@@ -68,7 +68,7 @@ Public Class Cell
                 ' Any failure reading DAT_ArrayCell is rethrown as InvalidAccessException with
                 ' Err044, and the original exception is not kept.
                 Try
-                    TempRect = CKG.DrawingA.DAT_ArrayCell(CInt(posA.RowPos), CInt(posA.ColPos)).AreaRectForFlame
+                    TempRect = CKG.DrawingA.DAT_ArrayCell(posA.RowPos, posA.ColPos).AreaRectForFlame
                 Catch ex As Exception
                     Throw New InvalidAccessException(CKG.ResMan.GetString("Err044"))
                 End Try
@@ -76,10 +76,10 @@ Public Class Cell
                 ' Clips to the right and bottom edges of AreaRect2. With X = 50, Width = 80 and
                 ' AreaRect2.Right = 100, the width becomes 50.
                 If TempRect.Right > CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Right Then
-                    TempRect.Width = CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Right - CInt(TempRect.X)
+                    TempRect.Width = CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Right - TempRect.X
                 End If
                 If TempRect.Bottom > CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Bottom Then
-                    TempRect.Height = CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Bottom - CInt(TempRect.Y)
+                    TempRect.Height = CKG.DrawingA.DAT_GridFlameStyle.AreaRect2.Bottom - TempRect.Y
                 End If
                 ' Shifted by the grid's Left and Top, so the result is not in grid-local
                 ' coordinates.
@@ -134,7 +134,7 @@ Public Class Cell
         If posA.OutOfCol = OutOfRangePos.InRect AndAlso posA.OutOfRow = OutOfRangePos.InRect Then
             Dim TempRect As Rectangle
             Try
-                TempRect = CKG.DrawingA.DAT_ArrayCell(CInt(posA.RowPos), CInt(posA.ColPos)).AreaRect
+                TempRect = CKG.DrawingA.DAT_ArrayCell(posA.RowPos, posA.ColPos).AreaRect
             Catch ex As Exception
                 Throw New InvalidAccessException(CKG.ResMan.GetString("Err044"))
             End Try

@@ -49,10 +49,10 @@ Friend Class DictBoolean
     ''' </summary>
     ''' <returns>found or not</returns>
     Friend Function TryGetColValue(Col As Integer, ByRef value As Boolean, ByRef priorityOrder As Integer) As Boolean
-        Dim RowV As RCValue
-        If DictionaryRC.TryGetValue(CkgKsFunc.KeyInt64(-1, Col, CellKind.Column), RowV) Then
-            value = RowV.Value
-            priorityOrder = RowV.PriorityOrder
+        Dim ColV As RCValue
+        If DictionaryRC.TryGetValue(CkgKsFunc.KeyInt64(-1, Col, CellKind.Column), ColV) Then
+            value = ColV.Value
+            priorityOrder = ColV.PriorityOrder
             Return True
         End If
         Return False

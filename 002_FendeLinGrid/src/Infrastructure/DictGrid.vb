@@ -307,13 +307,13 @@ Public Class DictGrid
             If Value > 1000000000 Or Value < 0 Then
                 Throw New ArgumentException(CKG.ResMan.GetString("Err001"))
             End If
-            Dim LastRow As Integer = RowsA
+            Dim OldRows As Integer = RowsA
             CKG.FocusingA.SetNoFocus()
             RowsA = Value
-            DeleteRows(RowsA, LastRow)
+            DeleteRows(RowsA, OldRows)
             If FixedRows > RowsA Then FixedRows = RowsA
             If TopRow > RowsA - 1 Then TopRow = RowsA - 1
-            If LastRow > RowsA Then CKG.DrawingA.MakeData()
+            If OldRows > RowsA Then CKG.DrawingA.MakeData()
             CKG.Sorting.LastSortClear()
             CKG.DrawingA.ScrollIndexA.UpdatedVScrollData = True
         End Set
@@ -332,13 +332,13 @@ Public Class DictGrid
             If Value > 1000000000 Or Value < 0 Then
                 Throw New ArgumentException(CKG.ResMan.GetString("Err002"))
             End If
-            Dim LastColA As Integer = ColsA
+            Dim OldCols As Integer = ColsA
             CKG.FocusingA.SetNoFocus()
             ColsA = Value
-            DeleteCols(ColsA, LastColA)
+            DeleteCols(ColsA, OldCols)
             If FixedCols > ColsA Then FixedCols = ColsA
             If LeftCol > ColsA - 1 Then LeftCol = ColsA - 1
-            If LastColA > ColsA Then CKG.DrawingA.MakeData()
+            If OldCols > ColsA Then CKG.DrawingA.MakeData()
             CKG.Sorting.LastSortClear()
             CKG.DrawingA.ScrollIndexA.UpdatedHScrollData = True
         End Set

@@ -153,9 +153,9 @@ Namespace Infrastructure
 					col1 = -1
 					col2 = -1
 				Case CellKind.DefaultCell
-					' CInt(Nothing) is 0, so the key for 0,0 of kind DefaultCell is deleted.
+					' The key for 0,0 of kind DefaultCell is deleted.
 					' TemplateVal itself is not touched.
-					Delete(CInt(Nothing), CInt(Nothing), cellTypeA)
+					Delete(0, 0, cellTypeA)
 					Return
 			End Select
 

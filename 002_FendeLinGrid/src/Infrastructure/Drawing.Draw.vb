@@ -392,7 +392,7 @@ Partial Public Class Drawing
         ' The icon is centred only when the area is taller than it. Otherwise it is top-aligned
         ' and may run past the bottom. Example: area height 30 and icon 24 give Y = Top + 3.
         If ValueAreaRect.Height > DI_IconRect.Height Then
-            DI_IconRect.Y = CInt(CInt(ValueAreaRect.Height - DI_IconRect.Height) / 2) + ValueAreaRect.Top
+            DI_IconRect.Y = CInt((ValueAreaRect.Height - DI_IconRect.Height) / 2) + ValueAreaRect.Top
         Else
             DI_IconRect.Y = ValueAreaRect.Top
         End If
@@ -402,8 +402,8 @@ Partial Public Class Drawing
         If DI_IconRect.Height >= 8 Then
             BGraphics.DrawImage(rectStyle.Icon.ToBitmap(), DI_IconRect)
         ElseIf DI_IconRect.Height > 3 Then  '描画領域が狭い時
-            DI_IconRect.X = ValueAreaRect.Left + CInt(CInt(ValueAreaRect.Width - 3) / 2)
-            DI_IconRect.Y = ValueAreaRect.Top + CInt(CInt(ValueAreaRect.Height - 3) / 2)
+            DI_IconRect.X = ValueAreaRect.Left + CInt((ValueAreaRect.Width - 3) / 2)
+            DI_IconRect.Y = ValueAreaRect.Top + CInt((ValueAreaRect.Height - 3) / 2)
             DI_IconRect.Height = 3
             DI_IconRect.Width = DI_IconRect.Height
             DI_SolidBrush.Color = Color.FromArgb(115, 194, 115)
@@ -435,7 +435,7 @@ Partial Public Class Drawing
         ' at the printer.
         NeverDrawA = True
 
-        BGraphics = DirectCast(e.Graphics, System.Drawing.Graphics)
+        BGraphics = e.Graphics
         BGraphics.Clear(System.Drawing.Color.White)
         ' True leaves out focus and scroll bars. A formula error is passed on after the grid is
         ' put back.

@@ -124,7 +124,7 @@ Partial Public Class Drawing
     End Property
 
     Private Sub DrawScrollBar()
-        Dim DSBPanBGrec As Rectangle
+        Dim ScrollBarCornerRect As Rectangle
         Dim DSBRowLineNumer As Integer
         Dim I As Integer, J As Integer, K As Integer
         Dim L As Integer
@@ -363,8 +363,8 @@ Partial Public Class Drawing
 
         ' Fills the square where both bars meet, which neither bar covers.
         If DAT_HorizontalScrollVisible And DAT_VerticalScrollVisible Then
-            DSBPanBGrec = New Rectangle(CKG.VScrollBar1.Left, CKG.HScrollBar1.Top, CKG.VScrollBar1.Width, CKG.HScrollBar1.Height)
-            BGraphics.FillRectangle(New SolidBrush(Color.FromArgb(237, 237, 237)), DSBPanBGrec)
+            ScrollBarCornerRect = New Rectangle(CKG.VScrollBar1.Left, CKG.HScrollBar1.Top, CKG.VScrollBar1.Width, CKG.HScrollBar1.Height)
+            BGraphics.FillRectangle(New SolidBrush(Color.FromArgb(237, 237, 237)), ScrollBarCornerRect)
         End If
 
         If PanVisibleA Then

@@ -27,13 +27,13 @@ Partial Public Class Drawing
                 DF_PenTop.DashPattern = DF_rectStyle.TopDashPattern
             End If
             ' Any width above 1 moves the far end one unit outward. The shadow code subtracts the
-            ' same DF_DrawLineBugFix again (for example at 379 and 561), so shadows end where the
+            ' same DF_WideLineEndExtra again, so shadows end where the
             ' line would have ended without it. The field is shared by all four sides, so each
             ' side sets it again before using it.
             If DF_rectStyle.TopWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             ' The pen is centred on y1, so a line wider than 1 extends both above and below
             ' AreaRectForFlame.Top.
@@ -87,9 +87,9 @@ Partial Public Class Drawing
                             ' junction then adds Ceiling(RightWidth / 2) in horizontal priority,
                             ' to cover the vertical line, or subtracts Floor(RightWidth / 2) in
                             ' vertical priority, to stop short of it.
-                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
+                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
                         Case Else
-                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix
+                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra
                     End Select
                 Case HV.Vertical
                     Select Case DF_TopHas1.Result()
@@ -100,9 +100,9 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_TopHas2.Result()
                         Case HasLineResult.Bottom
-                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
+                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
                         Case Else
-                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix
+                            DF_TopLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra
                     End Select
                 Case Else
             End Select
@@ -126,9 +126,9 @@ Partial Public Class Drawing
             End If
 
             If DF_rectStyle.BottomWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             DF_BottomLinePoints.y1 = DF_rectStyle.AreaRectForFlame.Bottom
             DF_BottomLinePoints.y2 = DF_BottomLinePoints.y1
@@ -186,13 +186,13 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_BottomHas2.Result()
                         Case HasLineResult.Top
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
                         Case HasLineResult.Bottom
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth / 2.0))
                         Case HasLineResult.TopBottom
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(Min(DF_rectStyle.RightWidth, DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth) / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(Min(DF_rectStyle.RightWidth, DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth) / 2.0))
                         Case Else
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra
                     End Select
                 Case HV.Vertical
                     Select Case DF_BottomHas1.Result()
@@ -210,13 +210,13 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_BottomHas2.Result()
                         Case HasLineResult.Top
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
                         Case HasLineResult.Bottom
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth / 2.0))
                         Case HasLineResult.TopLeftBottom, HasLineResult.TopBottom
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(Min(DF_rectStyle.RightWidth, DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth) / 2.0))
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(Min(DF_rectStyle.RightWidth, DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth) / 2.0))
                         Case Else
-                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_DrawLineBugFix
+                            DF_BottomLinePoints.x2 = DF_rectStyle.AreaRectForFlame.Right - 1 + DF_WideLineEndExtra
                     End Select
             End Select
             If DF_BottomLinePoints.x1 = DF_BottomLinePoints.x2 Then
@@ -236,9 +236,9 @@ Partial Public Class Drawing
                 DF_PenRight.DashPattern = DF_rectStyle.RightDashPattern
             End If
             If DF_rectStyle.RightWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             DF_RightLinePoints.x1 = DF_rectStyle.AreaRectForFlame.Right
             DF_RightLinePoints.x2 = DF_RightLinePoints.x1
@@ -293,13 +293,13 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_RightHas2.Result()
                         Case HasLineResult.Left
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DF_rectStyle.BottomWidth / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DF_rectStyle.BottomWidth / 2.0))
                         Case HasLineResult.Right
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth / 2.0))
                         Case HasLineResult.LeftRight, HasLineResult.LeftRightBottom
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(Min(DF_rectStyle.BottomWidth, DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth) / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(Min(DF_rectStyle.BottomWidth, DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth) / 2.0))
                         Case Else
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra
                     End Select
                 Case HV.Vertical
                     Select Case DF_RightHas1.Result()
@@ -317,13 +317,13 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_RightHas2.Result()
                         Case HasLineResult.Left
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
                         Case HasLineResult.Right
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth / 2.0))
                         Case HasLineResult.LeftRight
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(Min(DF_rectStyle.BottomWidth, DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth) / 2.0))
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(Min(DF_rectStyle.BottomWidth, DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth) / 2.0))
                         Case Else
-                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix
+                            DF_RightLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra
                     End Select
                 Case Else
             End Select
@@ -343,9 +343,9 @@ Partial Public Class Drawing
                 DF_PenLeft.DashPattern = DF_rectStyle.LeftDashPattern
             End If
             If DF_rectStyle.LeftWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             DF_LeftLinePoints.x1 = DF_rectStyle.AreaRectForFlame.Left
             DF_LeftLinePoints.x2 = DF_LeftLinePoints.x1
@@ -381,9 +381,9 @@ Partial Public Class Drawing
                     End Select
                     Select Case DF_LeftHas2.Result()
                         Case HasLineResult.Right
-                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix - CSng(System.Math.Floor(DF_rectStyle.BottomWidth / 2.0))
+                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra - CSng(System.Math.Floor(DF_rectStyle.BottomWidth / 2.0))
                         Case Else
-                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix
+                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra
                     End Select
                 Case HV.Vertical
                     '１つめの点
@@ -396,9 +396,9 @@ Partial Public Class Drawing
                     '２つめの点
                     Select Case DF_LeftHas2.Result()
                         Case HasLineResult.Right
-                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
+                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
                         Case Else
-                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_DrawLineBugFix
+                            DF_LeftLinePoints.y2 = DF_rectStyle.AreaRectForFlame.Bottom - 1 + DF_WideLineEndExtra
                     End Select
 
                 Case Else
@@ -413,12 +413,12 @@ Partial Public Class Drawing
         If DF_rectStyle.DrawFlame.Right Then
             ' This shadow pass reads the endpoints and neighbour flags stored by the first pass in
             ' DF_RightLinePoints, DF_RightHas1 and DF_RightHas2, so it must stay after that pass.
-            ' DF_DrawLineBugFix is set again here because the shared field still holds the left
+            ' DF_WideLineEndExtra is set again here because the shared field still holds the left
             ' side's value, which was computed last.
             If DF_rectStyle.RightWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             ' A non-zero value draws a one-pixel shadow just inside the right border, on this
             ' cell's side. For x1 = 100 and RightWidth = 3 the pen covers 99 to 101 (Floor(1.5) =
@@ -435,7 +435,7 @@ Partial Public Class Drawing
                 If DF_RightHas2.Left Then
                     DF_ShadowLine.y2 = DF_rectStyle.AreaRectForFlame.Bottom - CSng(System.Math.Floor(DF_rectStyle.BottomWidth / 2.0)) - 2
                 Else
-                    DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_DrawLineBugFix
+                    DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_WideLineEndExtra
                 End If
                 If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                     DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
@@ -475,7 +475,7 @@ Partial Public Class Drawing
                     If DF_RightHas2.Right Then
                         DF_ShadowLine.y2 = DF_rectStyle.AreaRectForFlame.Bottom - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos, DF_ColPos + 1).BottomWidth / 2.0)) - 1
                     Else
-                        DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_DrawLineBugFix
+                        DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_WideLineEndExtra
                     End If
                     If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                         DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
@@ -501,7 +501,7 @@ Partial Public Class Drawing
                     DF_ShadowLine.x1 = DF_RightLinePoints.x1 + CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
                     DF_ShadowLine.x2 = DF_ShadowLine.x1
                     DF_ShadowLine.y1 = DF_RightLinePoints.y1
-                    DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_DrawLineBugFix
+                    DF_ShadowLine.y2 = DF_RightLinePoints.y2 - DF_WideLineEndExtra
                     If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                         DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
                     End If
@@ -575,8 +575,8 @@ Partial Public Class Drawing
             If (PriorityLineA = HV.Vertical AndAlso (DF_RightHas2.Bottom = False)) OrElse _
             ((DF_RightHas2.Bottom Or DF_RightHas2.Left Or DF_RightHas2.Right) = False) Then
                 ' The matching cap below the bottom end starts one unit past y2 after removing the
-                ' DF_DrawLineBugFix extension.
-                DF_ShadowLine.y1 = DF_RightLinePoints.y2 - DF_DrawLineBugFix + 1
+                ' DF_WideLineEndExtra extension.
+                DF_ShadowLine.y1 = DF_RightLinePoints.y2 - DF_WideLineEndExtra + 1
                 DF_ShadowLine.y2 = DF_ShadowLine.y1
                 If (DF_rectStyle.RightWidth > 1) AndAlso (DF_RowPos < DAT_ArrayCell.GetUpperBound(0)) AndAlso (OrgMergeAppearance(DF_RowPos + 1, DF_ColPos) <> 0) Then
                     DF_ShadowLine.x1 = DF_RightLinePoints.x1 - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
@@ -626,9 +626,9 @@ Partial Public Class Drawing
         '線の描画-下（グラデーション設定の影の描画も含む）-------------------------------
         If DF_rectStyle.DrawFlame.Bottom Then
             If DF_rectStyle.BottomWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             If OrgMergeAppearance(DF_RowPos, DF_ColPos) <> 0 Then
                 ' The bottom shadow sits one pixel above the bottom pen. For y1 = 50 and
@@ -646,7 +646,7 @@ Partial Public Class Drawing
                     DF_ShadowLine.x2 -= CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0))
                     DF_ShadowLine.x2 = DF_rectStyle.AreaRectForFlame.Right - CSng(System.Math.Floor(DF_rectStyle.RightWidth / 2.0)) - 1
                 Else
-                    DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_DrawLineBugFix
+                    DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_WideLineEndExtra
                 End If
                 If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                     DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
@@ -662,7 +662,7 @@ Partial Public Class Drawing
             End If
 
             ' This shadow belongs to the row below and lies just under the pen. The last row has
-            ' no such neighbour and instead uses the cell's own Appearance at 603.
+            ' no such neighbour and instead uses the cell's own Appearance.
             If DF_RowPos < DAT_ArrayCell.GetUpperBound(0) Then
                 If OrgMergeAppearance(DF_RowPos + 1, DF_ColPos) <> 0 Then
                     DF_ShadowLine.y1 = DF_BottomLinePoints.y1 + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
@@ -675,7 +675,7 @@ Partial Public Class Drawing
                     If DF_BottomHas2.Bottom Then
                         DF_ShadowLine.x2 = DF_rectStyle.AreaRectForFlame.Right - CSng(System.Math.Floor(DAT_ArrayCell(DF_RowPos + 1, DF_ColPos).RightWidth / 2.0)) - 1
                     Else
-                        DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_DrawLineBugFix
+                        DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_WideLineEndExtra
                     End If
                     If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                         DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
@@ -692,7 +692,7 @@ Partial Public Class Drawing
             Else
                 If DF_rectStyle.Appearance = 1 Then
                     DF_ShadowLine.x1 = DF_BottomLinePoints.x1
-                    DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_DrawLineBugFix
+                    DF_ShadowLine.x2 = DF_BottomLinePoints.x2 - DF_WideLineEndExtra
                     DF_ShadowLine.y1 = DF_BottomLinePoints.y1 + CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
                     DF_ShadowLine.y2 = DF_ShadowLine.y1
                     If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
@@ -757,12 +757,12 @@ Partial Public Class Drawing
                 End If
             End If
             ' The right end of the bottom line gets the same caps, one column right of the line's
-            ' end after removing DF_DrawLineBugFix. The upper half is drawn only for widths above
+            ' end after removing DF_WideLineEndExtra. The upper half is drawn only for widths above
             ' 1.
             If (PriorityLineA = HV.Horizontal AndAlso (DF_BottomHas2.Right = False)) OrElse _
             ((DF_BottomHas2.Bottom Or DF_BottomHas2.Top Or DF_BottomHas2.Right) = False) Then
 
-                DF_ShadowLine.x1 = DF_BottomLinePoints.x2 - DF_DrawLineBugFix + 1
+                DF_ShadowLine.x1 = DF_BottomLinePoints.x2 - DF_WideLineEndExtra + 1
                 DF_ShadowLine.x2 = DF_ShadowLine.x1
                 If DF_rectStyle.BottomWidth > 1 Then
                     If DF_ColPos < DAT_ArrayCell.GetUpperBound(1) Then
@@ -849,9 +849,9 @@ Partial Public Class Drawing
         If DF_rectStyle.DrawFlame.Left Then
             '枠の左線の描画
             If DF_rectStyle.LeftWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
 
             ' The left shadow lies just right of the left pen, at x1 + Ceiling(LeftWidth / 2). For
@@ -869,7 +869,7 @@ Partial Public Class Drawing
                 If DF_LeftHas2.Right Then
                     DF_ShadowLine.y2 = DF_rectStyle.AreaRectForFlame.Bottom - CSng(System.Math.Ceiling(DF_rectStyle.BottomWidth / 2.0))
                 Else
-                    DF_ShadowLine.y2 = DF_LeftLinePoints.y2 - DF_DrawLineBugFix
+                    DF_ShadowLine.y2 = DF_LeftLinePoints.y2 - DF_WideLineEndExtra
                 End If
                 If DF_ShadowLine.y1 = DF_ShadowLine.y2 Then
                     DF_ShadowLine.y2 = DF_ShadowLine.y2 + 0.1
@@ -885,7 +885,7 @@ Partial Public Class Drawing
                 BGraphics.DrawLine(DF_PenShadow, DF_ShadowLine.x1, DF_ShadowLine.y1, DF_ShadowLine.x2, DF_ShadowLine.y2)
             End If
 
-            ' The cap above the left line is drawn only at a free top end. The cap below it at 807
+            ' The cap above the left line is drawn only at a free top end. The cap below it
             ' has no such condition and depends only on the row below.
             If (PriorityLineA = HV.Vertical AndAlso (DF_LeftHas1.Top = False)) OrElse _
             ((DF_LeftHas1.Top Or DF_LeftHas1.Right) = False) Then
@@ -915,8 +915,8 @@ Partial Public Class Drawing
                 DF_ShadowLine.x1 = DF_LeftLinePoints.x1
                 DF_ShadowLine.x2 = DF_LeftLinePoints.x1 + CSng(System.Math.Ceiling(DF_rectStyle.LeftWidth / 2.0)) - 1
                 ' The cap sits one unit below the bottom end of the left line after removing the
-                ' DF_DrawLineBugFix extension.
-                DF_ShadowLine.y1 = DF_LeftLinePoints.y2 - DF_DrawLineBugFix + 1
+                ' DF_WideLineEndExtra extension.
+                DF_ShadowLine.y1 = DF_LeftLinePoints.y2 - DF_WideLineEndExtra + 1
                 DF_ShadowLine.y2 = DF_ShadowLine.y1
                 If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                     DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
@@ -938,9 +938,9 @@ Partial Public Class Drawing
         '線の描画-上(グラデーション設定の影の描画も含む)---------------------------------
         If DF_rectStyle.DrawFlame.Top Then
             If DF_rectStyle.TopWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
 
             ' The top shadow lies just below the top pen, at y1 + Ceiling(TopWidth / 2). For y1 =
@@ -958,7 +958,7 @@ Partial Public Class Drawing
                 If DF_TopHas2.Bottom Then
                     DF_ShadowLine.x2 = DF_rectStyle.AreaRectForFlame.Right - CSng(System.Math.Ceiling(DF_rectStyle.RightWidth / 2.0))
                 Else
-                    DF_ShadowLine.x2 = DF_TopLinePoints.x2 - DF_DrawLineBugFix
+                    DF_ShadowLine.x2 = DF_TopLinePoints.x2 - DF_WideLineEndExtra
                 End If
                 If DF_ShadowLine.x1 = DF_ShadowLine.x2 Then
                     DF_ShadowLine.x2 = DF_ShadowLine.x2 + 0.1
@@ -999,8 +999,8 @@ Partial Public Class Drawing
             ((DF_TopHas2.Bottom Or DF_TopHas2.Right) = False) Then
                 If (DF_ColPos < DAT_ArrayCell.GetUpperBound(1)) AndAlso (OrgMergeAppearance(DF_RowPos, DF_ColPos + 1) <> 0) Then
                     ' The right cap sits one column past the top line's end after removing
-                    ' DF_DrawLineBugFix.
-                    DF_ShadowLine.x1 = DF_TopLinePoints.x2 - DF_DrawLineBugFix + 1
+                    ' DF_WideLineEndExtra.
+                    DF_ShadowLine.x1 = DF_TopLinePoints.x2 - DF_WideLineEndExtra + 1
                     DF_ShadowLine.x2 = DF_ShadowLine.x1
                     DF_ShadowLine.y1 = DF_TopLinePoints.y1
                     DF_ShadowLine.y2 = DF_TopLinePoints.y1 + CSng(System.Math.Ceiling(DF_rectStyle.TopWidth / 2.0)) - 1

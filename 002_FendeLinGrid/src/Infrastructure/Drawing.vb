@@ -113,7 +113,7 @@ Partial Public Class Drawing
     Private DF_PenRight As Pen
     Private DF_PenBottom As Pen
     Private DF_PenShadow As Pen
-    Private DF_DrawLineBugFix As Integer
+    Private DF_WideLineEndExtra As Integer
     Private DF_TopLinePoints As LinePoints
     Private DF_BottomLinePoints As LinePoints
     Private DF_LeftLinePoints As LinePoints
@@ -624,9 +624,9 @@ Partial Public Class Drawing
             ' ends at Right - 1 or Bottom - 1, the last pixel of the area. The flag is recomputed
             ' for each side before use.
             If rectStyle.TopWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             ' Top and left use Ceiling, while right and bottom use Floor, because a Rectangle's
             ' Top and Left are inside it but its Right and Bottom are one past the last pixel.
@@ -640,10 +640,10 @@ Partial Public Class Drawing
             ' RightWidth = 2 and TopWidth = 3 give x1 = 8 and x2 = 50 - 1 + 2 + 1 = 52.
             If Me.PriorityLineA = HV.Horizontal Then
                 DF_TopLinePoints.x1 = rectStyle.AreaRect.Left - rectStyle.LeftWidth
-                DF_TopLinePoints.x2 = rectStyle.AreaRect.Right - 1 + rectStyle.RightWidth + DF_DrawLineBugFix
+                DF_TopLinePoints.x2 = rectStyle.AreaRect.Right - 1 + rectStyle.RightWidth + DF_WideLineEndExtra
             Else
                 DF_TopLinePoints.x1 = rectStyle.AreaRect.Left
-                DF_TopLinePoints.x2 = rectStyle.AreaRect.Right - 1 + DF_DrawLineBugFix
+                DF_TopLinePoints.x2 = rectStyle.AreaRect.Right - 1 + DF_WideLineEndExtra
             End If
             ' A one-pixel-wide area without the extension gives x1 = x2. The 0.1 nudge keeps the
             ' line from being zero-length. Top and left nudge only on exact equality.
@@ -659,18 +659,18 @@ Partial Public Class Drawing
                 DF_PenLeft.DashPattern = rectStyle.LeftDashPattern
             End If
             If rectStyle.LeftWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             DF_LeftLinePoints.x1 = rectStyle.AreaRect.Left - CSng(System.Math.Ceiling(rectStyle.LeftWidth / 2))
             DF_LeftLinePoints.x2 = DF_LeftLinePoints.x1
             If Me.PriorityLineA = HV.Vertical Then
                 DF_LeftLinePoints.y1 = rectStyle.AreaRect.Top - rectStyle.TopWidth
-                DF_LeftLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + rectStyle.BottomWidth + DF_DrawLineBugFix
+                DF_LeftLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + rectStyle.BottomWidth + DF_WideLineEndExtra
             Else
                 DF_LeftLinePoints.y1 = rectStyle.AreaRect.Top
-                DF_LeftLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + DF_DrawLineBugFix
+                DF_LeftLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + DF_WideLineEndExtra
             End If
             If DF_LeftLinePoints.y1 = DF_LeftLinePoints.y2 Then DF_LeftLinePoints.y2 = CSng(DF_LeftLinePoints.y2 + 0.1)
         End If
@@ -684,9 +684,9 @@ Partial Public Class Drawing
                 DOF_PenRight.DashPattern = rectStyle.RightDashPattern
             End If
             If rectStyle.RightWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             ' Example: Right = 50 (last inside pixel 49) and RightWidth = 3 give x = 51, so the
             ' pen covers columns 50 to 52. With RightWidth = 1, x = 50. Either way the line starts
@@ -695,10 +695,10 @@ Partial Public Class Drawing
             DF_RightLinePoints.x2 = DF_RightLinePoints.x1
             If Me.PriorityLineA = HV.Vertical Then
                 DF_RightLinePoints.y1 = rectStyle.AreaRect.Top - rectStyle.TopWidth
-                DF_RightLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + rectStyle.BottomWidth + DF_DrawLineBugFix
+                DF_RightLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + rectStyle.BottomWidth + DF_WideLineEndExtra
             Else
                 DF_RightLinePoints.y1 = rectStyle.AreaRect.Top
-                DF_RightLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + DF_DrawLineBugFix
+                DF_RightLinePoints.y2 = rectStyle.AreaRect.Bottom - 1 + DF_WideLineEndExtra
             End If
             ' Right and bottom also nudge when the end is before the start, but only by 0.1.
             If DF_RightLinePoints.y1 >= DF_RightLinePoints.y2 Then DF_RightLinePoints.y2 = CSng(DF_RightLinePoints.y2 + 0.1)
@@ -713,18 +713,18 @@ Partial Public Class Drawing
                 DOF_PenBottom.DashPattern = rectStyle.BottomDashPattern
             End If
             If rectStyle.BottomWidth > 1 Then
-                DF_DrawLineBugFix = 1
+                DF_WideLineEndExtra = 1
             Else
-                DF_DrawLineBugFix = 0
+                DF_WideLineEndExtra = 0
             End If
             DF_BottomLinePoints.y1 = rectStyle.AreaRect.Bottom + CSng(System.Math.Floor(rectStyle.BottomWidth / 2))
             DF_BottomLinePoints.y2 = DF_BottomLinePoints.y1
             If Me.PriorityLineA = HV.Horizontal Then
                 DF_BottomLinePoints.x1 = rectStyle.AreaRect.Left - rectStyle.LeftWidth
-                DF_BottomLinePoints.x2 = rectStyle.AreaRect.Right - 1 + rectStyle.RightWidth + DF_DrawLineBugFix
+                DF_BottomLinePoints.x2 = rectStyle.AreaRect.Right - 1 + rectStyle.RightWidth + DF_WideLineEndExtra
             Else
                 DF_BottomLinePoints.x1 = rectStyle.AreaRect.Left
-                DF_BottomLinePoints.x2 = rectStyle.AreaRect.Right - 1 + DF_DrawLineBugFix
+                DF_BottomLinePoints.x2 = rectStyle.AreaRect.Right - 1 + DF_WideLineEndExtra
             End If
             If DF_BottomLinePoints.x1 >= DF_BottomLinePoints.x2 Then DF_BottomLinePoints.x2 = CSng(DF_BottomLinePoints.x2 + 0.1)
         End If

@@ -940,7 +940,7 @@ Namespace Infrastructure
                     Case FocusingMethods.ByAlone, FocusingMethods.ByRange
                         Dim iTemp As Integer
                         Dim iTemp2 As Integer
-                        Dim BINCursor As Boolean = False
+                        Dim WaitCursorShown As Boolean = False
 
                         ' ABSif0then1 counts a zero-width span as 1, so a single line still gives
                         ' a nonzero size. Example: rows 5..5 and columns 2..4 give 1 * 2 = 2. Only
@@ -951,7 +951,7 @@ Namespace Infrastructure
                             ' DoEvents lets the cursor change paint before the long loop blocks
                             ' the UI thread.
                             Application.DoEvents()
-                            BINCursor = True
+                            WaitCursorShown = True
                         End If
 
                         For iTemp = SFMnewRow1 To SFMnewRow2
@@ -967,20 +967,20 @@ Namespace Infrastructure
                             Next
                         Next
 
-                        If BINCursor Then
+                        If WaitCursorShown Then
                             CKG.Cursor = TempCursor
                             Application.DoEvents()
                         End If
 
                     Case FocusingMethods.ByCol, FocusingMethods.ByColAlone
                         Dim iTemp As Integer
-                        Dim BINCursor As Boolean = False
+                        Dim WaitCursorShown As Boolean = False
 
                         If ABSif0then1(SFMnewCol2 - SFMnewCol1) > 50000 Then
                             TempCursor = CKG.Cursor
                             CKG.Cursor = Cursors.WaitCursor
                             Application.DoEvents()
-                            BINCursor = True
+                            WaitCursorShown = True
                         End If
 
                         For iTemp = SFMnewCol1 To SFMnewCol2
@@ -991,20 +991,20 @@ Namespace Infrastructure
                             End If
                         Next
 
-                        If BINCursor Then
+                        If WaitCursorShown Then
                             CKG.Cursor = TempCursor
                             Application.DoEvents()
                         End If
 
                     Case FocusingMethods.ByRow, FocusingMethods.ByRowAlone
                         Dim iTemp As Integer
-                        Dim BINCursor As Boolean = False
+                        Dim WaitCursorShown As Boolean = False
 
                         If ABSif0then1(SFMnewRow2 - SFMnewRow1) > 50000 Then
                             TempCursor = CKG.Cursor
                             CKG.Cursor = Cursors.WaitCursor
                             Application.DoEvents()
-                            BINCursor = True
+                            WaitCursorShown = True
                         End If
 
                         For iTemp = SFMnewRow1 To SFMnewRow2
@@ -1015,7 +1015,7 @@ Namespace Infrastructure
                             End If
                         Next
 
-                        If BINCursor Then
+                        If WaitCursorShown Then
                             CKG.Cursor = TempCursor
                             Application.DoEvents()
                         End If
@@ -1172,8 +1172,8 @@ Namespace Infrastructure
                                         Exit For
                                     End If
                                 ElseIf MergeInfoA.IsMerged Then
-                                    iTemp3 = CType(MergeInfoA.MergeRow, Integer)
-                                    iTemp4 = CType(MergeInfoA.MergeCol, Integer)
+                                    iTemp3 = MergeInfoA.MergeRow
+                                    iTemp4 = MergeInfoA.MergeCol
                                     If Merge1.Row1 > iTemp3 OrElse Merge1.Col1 > iTemp4 OrElse
                                        Merge1.Row2 < iTemp3 + MergeInfoA.MergeOrgDown OrElse Merge1.Col2 < iTemp4 + MergeInfoA.MergeOrgRight Then
                                         Merge2.Row1 = iTemp3
@@ -1229,60 +1229,60 @@ Namespace Infrastructure
                         End If
                     End Try
                 Else
-                    'フォーカスの起点と終点から、その間にあるセルに再度フォーカスを設定する。①
-                    Dim TMP_Flg As Boolean
+                    'フォーカスの起点と終点から、その間にあるセルに再度フォーカスを設定する。
+                    Dim FoundVisibleLine As Boolean
                     Dim iTemp As Integer
-                    TMP_Flg = False
+                    FoundVisibleLine = False
                     ' For a range, each edge is moved inward to the first visible row or column,
                     ' so the frame never starts or ends on a hidden line. If every line on one
                     ' axis is hidden, ArgumentException is thrown.
                     For iTemp = IndexForPosA.Row1 To IndexForPosA.Row2
                         If CKG.DicVisible.GetValue(iTemp, -1, CellKind.Row) = True Then
                             IndexForPosA.Row1 = iTemp
-                            TMP_Flg = True
+                            FoundVisibleLine = True
                             Exit For
                         End If
                     Next
-                    If TMP_Flg = False Then
+                    If FoundVisibleLine = False Then
                         CKG_Drawing.Draw()
                         IsNowSetingFocus = False
                         Throw New ArgumentException(CKG.ResMan.GetString("Err012"))
                     End If
-                    TMP_Flg = False
+                    FoundVisibleLine = False
                     For iTemp = IndexForPosA.Row2 To IndexForPosA.Row1 Step -1
                         If CKG.DicVisible.GetValue(iTemp, -1, CellKind.Row) = True Then
                             IndexForPosA.Row2 = iTemp
-                            TMP_Flg = True
+                            FoundVisibleLine = True
                             Exit For
                         End If
                     Next
-                    If TMP_Flg = False Then
+                    If FoundVisibleLine = False Then
                         CKG_Drawing.Draw()
                         IsNowSetingFocus = False
                         Throw New ArgumentException(CKG.ResMan.GetString("Err012"))
                     End If
-                    TMP_Flg = False
+                    FoundVisibleLine = False
                     For iTemp = IndexForPosA.Col1 To IndexForPosA.Col2
                         If CKG.DicVisible.GetValue(-1, iTemp, CellKind.Column) = True Then
                             IndexForPosA.Col1 = iTemp
-                            TMP_Flg = True
+                            FoundVisibleLine = True
                             Exit For
                         End If
                     Next
-                    If TMP_Flg = False Then
+                    If FoundVisibleLine = False Then
                         CKG_Drawing.Draw()
                         IsNowSetingFocus = False
                         Throw New ArgumentException(CKG.ResMan.GetString("Err012"))
                     End If
-                    TMP_Flg = False
+                    FoundVisibleLine = False
                     For iTemp = IndexForPosA.Col2 To IndexForPosA.Col1 Step -1
                         If CKG.DicVisible.GetValue(-1, iTemp, CellKind.Column) = True Then
                             IndexForPosA.Col2 = iTemp
-                            TMP_Flg = True
+                            FoundVisibleLine = True
                             Exit For
                         End If
                     Next
-                    If TMP_Flg = False Then
+                    If FoundVisibleLine = False Then
                         CKG_Drawing.Draw()
                         IsNowSetingFocus = False
                         Throw New ArgumentException(CKG.ResMan.GetString("Err012"))
@@ -2511,7 +2511,7 @@ Namespace Infrastructure
                     Select Case KeyCode
                         Case Keys.Up
                             NewEnd = -1
-                            Dim CALCurBREAD_Flg As Boolean = False
+                            Dim HitBlockedCell As Boolean = False
                             ' The wait cursor appears above 50000 cells to scan. Example: main row
                             ' 1000, FixedRows 1 and a 60-column span give 999 * 60 = 59940.
                             If (Me.Row - CKG.DicGrid.FixedRows) * ((Col2 - Col1) + 1) > 50000 Then
@@ -2522,11 +2522,11 @@ Namespace Infrastructure
                             For x = Me.Row - 1 To CKG.DicGrid.FixedRows Step -1
                                 For y = Col1 To Col2
                                     If CKG.DicVisible.GetValue(x, y, CellKind.Cell) = False OrElse CKG.DicCanFocus.GetValue(x, y, CellKind.Cell) = False Then
-                                        CALCurBREAD_Flg = True
+                                        HitBlockedCell = True
                                         Exit For
                                     End If
                                 Next
-                                If CALCurBREAD_Flg Then
+                                If HitBlockedCell Then
                                     Exit For
                                 Else
                                     NewEnd = x
@@ -2550,7 +2550,7 @@ Namespace Infrastructure
                             End If
                         Case Keys.Down
                             NewEnd = -1
-                            Dim CALCurBREAD_Flg As Boolean = False
+                            Dim HitBlockedCell As Boolean = False
                             If (CKG.DicGrid.Rows - Me.Row) * ((Col2 - Col1) + 1) > 50000 Then
                                 TempCursor = CKG.Cursor
                                 CKG.Cursor = Cursors.WaitCursor
@@ -2559,11 +2559,11 @@ Namespace Infrastructure
                             For x = Me.Row + 1 To CKG.DicGrid.Rows - 1
                                 For y = Col1 To Col2
                                     If CKG.DicVisible.GetValue(x, y, CellKind.Cell) = False OrElse CKG.DicCanFocus.GetValue(x, y, CellKind.Cell) = False Then
-                                        CALCurBREAD_Flg = True
+                                        HitBlockedCell = True
                                         Exit For
                                     End If
                                 Next
-                                If CALCurBREAD_Flg Then
+                                If HitBlockedCell Then
                                     Exit For
                                 Else
                                     NewEnd = x
@@ -2585,7 +2585,7 @@ Namespace Infrastructure
                             End If
                         Case Keys.Left
                             NewEnd = -1
-                            Dim CALCurBREAD_Flg As Boolean = False
+                            Dim HitBlockedCell As Boolean = False
                             If (Me.Col - CKG.DicGrid.FixedCols) * ((Row2 - Row1) + 1) > 50000 Then
                                 TempCursor = CKG.Cursor
                                 CKG.Cursor = Cursors.WaitCursor
@@ -2594,11 +2594,11 @@ Namespace Infrastructure
                             For y = Me.Col - 1 To CKG.DicGrid.FixedCols Step -1
                                 For x = Row1 To Row2
                                     If CKG.DicVisible.GetValue(x, y, CellKind.Cell) = False OrElse CKG.DicCanFocus.GetValue(x, y, CellKind.Cell) = False Then
-                                        CALCurBREAD_Flg = True
+                                        HitBlockedCell = True
                                         Exit For
                                     End If
                                 Next
-                                If CALCurBREAD_Flg Then
+                                If HitBlockedCell Then
                                     Exit For
                                 Else
                                     NewEnd = y
@@ -2620,7 +2620,7 @@ Namespace Infrastructure
                             End If
                         Case Keys.Right
                             NewEnd = -1
-                            Dim CALCurBREAD_Flg As Boolean = False
+                            Dim HitBlockedCell As Boolean = False
                             If (CKG.DicGrid.Cols - Me.Col) * ((Row2 - Row1) + 1) > 50000 Then
                                 TempCursor = CKG.Cursor
                                 CKG.Cursor = Cursors.WaitCursor
@@ -2629,11 +2629,11 @@ Namespace Infrastructure
                             For y = Me.Col + 1 To CKG.DicGrid.Cols - 1
                                 For x = Row1 To Row2
                                     If CKG.DicVisible.GetValue(x, y, CellKind.Cell) = False OrElse CKG.DicCanFocus.GetValue(x, y, CellKind.Cell) = False Then
-                                        CALCurBREAD_Flg = True
+                                        HitBlockedCell = True
                                         Exit For
                                     End If
                                 Next
-                                If CALCurBREAD_Flg Then
+                                If HitBlockedCell Then
                                     Exit For
                                 Else
                                     NewEnd = y

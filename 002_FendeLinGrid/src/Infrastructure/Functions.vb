@@ -37,7 +37,7 @@ Namespace Infrastructure
 
             Dim position As PositionInfo = CKG.DrawingA.DAT_DicIndexToPosition.GetValue(row, col)
             ' A cell outside the displayed area gives -1, -1.
-            If CType(position.OutOfCol, Integer) <> 0 Or CType(position.OutOfRow, Integer) <> 0 Then
+            If position.OutOfCol <> OutOfRangePos.InRect Or position.OutOfRow <> OutOfRangePos.InRect Then
                 rowPosition = -1
                 colPosition = -1
             Else

@@ -149,8 +149,8 @@ Namespace Infrastructure
                     ' Example: L 120 with ratio -0.25 gives 120 - 30 = 90.
                     HLS.L = CShort(HLS.L - HLS.L * -ratio)
             End Select
-            ' When ShadowStyle is nonzero the shifted colour is returned as an opaque grey.
-            If CInt(CKG.DrawingA.ShadowStyle) = 0 Then
+            ' When ShadowStyle is Mono the shifted colour is returned as an opaque grey.
+            If CKG.DrawingA.ShadowStyle = ShadowStyles.Color Then
                 Return ColorFromHLS(HLS)
             Else
                 Dim newColor As Color = ColorFromHLS(HLS)
@@ -402,7 +402,7 @@ Namespace Infrastructure
                     Return 1000000000000000000 + row
 
                 Case CellKind.Column     '列に対応するキー
-                    Return CLng(2000000000000000000 + col)
+                    Return 2000000000000000000 + col
 
                 Case CellKind.Cell  '行列に対応するキー
                     ' Example: row 3, col 5 gives 3000000005.
@@ -566,11 +566,11 @@ Namespace Infrastructure
             Dim i As Integer
             Dim p As Integer
             Dim m As Integer
-            Dim work() As Object
+            Dim pivot() As Object
             Dim temp() As Object
             Dim upperData As Integer = arrayObj.GetUpperBound(0)
 
-            ReDim work(upperData)
+            ReDim pivot(upperData)
             ReDim temp(upperData)
 
             If lower = -1 Then
@@ -587,7 +587,7 @@ Namespace Infrastructure
                 ' Copies the middle record as the pivot, because swaps may move that record during
                 ' partitioning.
                 For i = 0 To upperData
-                    work(i) = arrayObj(i, (lower + upper) \ 2)
+                    pivot(i) = arrayObj(i, (lower + upper) \ 2)
                 Next
 
                 '比較回数ループ
@@ -602,17 +602,17 @@ Namespace Infrastructure
                             Case SortType.ByNumber
                                 ' Numeric keys go through CLng, so fractions are rounded and
                                 ' non-numeric values throw.
-                                Do While Not CLng(arrayObj(key, p)) >= CLng(work(key))
+                                Do While Not CLng(arrayObj(key, p)) >= CLng(pivot(key))
                                     p = p + 1
                                 Loop
-                                Do While Not CLng(arrayObj(key, m)) <= CLng(work(key))
+                                Do While Not CLng(arrayObj(key, m)) <= CLng(pivot(key))
                                     m = m - 1
                                 Loop
                             Case Else
-                                Do While Not (CStr(arrayObj(key, p)) >= CStr(work(key)))
+                                Do While Not (CStr(arrayObj(key, p)) >= CStr(pivot(key)))
                                     p = p + 1
                                 Loop
-                                Do While Not (CStr(arrayObj(key, m)) <= CStr(work(key)))
+                                Do While Not (CStr(arrayObj(key, m)) <= CStr(pivot(key)))
                                     m = m - 1
                                 Loop
                         End Select
@@ -621,17 +621,17 @@ Namespace Infrastructure
 
                         Select Case sortType
                             Case SortType.ByNumber
-                                Do While Not CLng(arrayObj(key, p)) <= CLng(work(key))
+                                Do While Not CLng(arrayObj(key, p)) <= CLng(pivot(key))
                                     p = p + 1
                                 Loop
-                                Do While Not CLng(arrayObj(key, m)) >= CLng(work(key))
+                                Do While Not CLng(arrayObj(key, m)) >= CLng(pivot(key))
                                     m = m - 1
                                 Loop
                             Case Else
-                                Do While Not (CStr(arrayObj(key, p)) <= CStr(work(key)))
+                                Do While Not (CStr(arrayObj(key, p)) <= CStr(pivot(key)))
                                     p = p + 1
                                 Loop
-                                Do While Not (CStr(arrayObj(key, m)) >= CStr(work(key)))
+                                Do While Not (CStr(arrayObj(key, m)) >= CStr(pivot(key)))
                                     m = m - 1
                                 Loop
                         End Select
@@ -744,13 +744,13 @@ Namespace Infrastructure
             If RPN.IndexOf("NaN") >= 0 Then
                 Return Double.NaN
             End If
-            Dim solution() As String = GetElement(RPN, ",")
-            For i As Integer = 0 To solution.GetUpperBound(0)
+            Dim tokens() As String = GetElement(RPN, ",")
+            For i As Integer = 0 To tokens.GetUpperBound(0)
                 ' Numeric tokens are pushed. Any other token is an operator applying to the top
                 ' two values.
-                If IsNumeric(solution(i)) Then
+                If IsNumeric(tokens(i)) Then
                     ReDim Preserve NumStack(NumStack.GetUpperBound(0) + 1)
-                    NumStack(NumStack.GetUpperBound(0)) = CDbl(solution(i))
+                    NumStack(NumStack.GetUpperBound(0)) = CDbl(tokens(i))
                 Else
                     ' VarA is the value pushed earlier, so "8,2,-" gives 6 and "2,3,^" gives 8.
                     ' "m" is Mod.
@@ -759,7 +759,7 @@ Namespace Infrastructure
                     ' Dropping two from a two-value stack gives upper bound -1, an empty array.
                     ' Fewer than two operands throw.
                     ReDim Preserve NumStack(NumStack.GetUpperBound(0) - 2)
-                    Select Case solution(i)
+                    Select Case tokens(i)
                         Case "*"
                             Result = VarA * VarB
                         Case "/"

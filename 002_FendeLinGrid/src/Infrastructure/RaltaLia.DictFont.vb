@@ -407,7 +407,7 @@ Namespace Infrastructure
                           ByVal cellTypeA As CellKind)
             Dim Rows As Integer
             Dim Cols As Integer
-            Dim Sheet1Value As Font = Nothing
+            Dim MovedFont As Font = Nothing
             Dim RCValue1 As New RCValue
             Dim New1 As Long
             Dim Old1 As Long
@@ -433,8 +433,8 @@ Namespace Infrastructure
                             For Cols = 0 To CKG.DicGrid.Cols - 1
                                 New1 = CkgKsFunc.KeyInt64(Rows, Cols, CellKind.Cell)
                                 Old1 = CkgKsFunc.KeyInt64(Rows - (lastIndex - firstIndex + 1), Cols, CellKind.Cell)
-                                If DictionaryA.TryGetValue(New1, Sheet1Value) Then
-                                    DictionaryA(Old1) = Sheet1Value
+                                If DictionaryA.TryGetValue(New1, MovedFont) Then
+                                    DictionaryA(Old1) = MovedFont
                                 Else
                                     DictionaryA.Remove(Old1)
                                 End If
@@ -491,8 +491,8 @@ Namespace Infrastructure
                             For Rows = 0 To CKG.DicGrid.Rows - 1
                                 New1 = CkgKsFunc.KeyInt64(Rows, Cols, CellKind.Cell)
                                 Old1 = CkgKsFunc.KeyInt64(Rows, Cols - (lastIndex - firstIndex + 1), CellKind.Cell)
-                                If DictionaryA.TryGetValue(New1, Sheet1Value) Then
-                                    DictionaryA(Old1) = Sheet1Value
+                                If DictionaryA.TryGetValue(New1, MovedFont) Then
+                                    DictionaryA(Old1) = MovedFont
                                 Else
                                     DictionaryA.Remove(Old1)
                                 End If

@@ -511,7 +511,7 @@ Namespace Infrastructure
         Friend Sub MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
             ' Runs on every mouse button. It puts back the icon that the previous click replaced
             ' with an arrow, so only the current key shows one.
-            ReIcon()
+            RestoreRememberedIcon()
             If e.Button = MouseButtons.Left AndAlso
                 CKG.Cursor = Cursors.Default Then
                 ' Clicks in the top-left corner (a header row and a header column) only redraw.
@@ -551,7 +551,7 @@ Namespace Infrastructure
                             End If
 
                             ' The arrow always goes in row 0 of the clicked column, whichever
-                            ' header row was clicked. The old icon and size are kept for ReIcon.
+                            ' header row was clicked. The old icon and size are kept for RestoreRememberedIcon.
                             memIconRC(0) = 0 : memIconRC(1) = LastSorts(0).Key
                             memIconA = CKG.ValuesA.Icon(0, LastSorts(0).Key)
                             memIconSizeA = CKG.Cell(0, LastSorts(0).Key).IconSize
@@ -600,7 +600,7 @@ Namespace Infrastructure
 
                             ' The arrow always goes in column 0 of the clicked row, whichever
                             ' header column was clicked. The old icon and size are kept for
-                            ' ReIcon.
+                            ' RestoreRememberedIcon.
                             memIconRC(1) = 0 : memIconRC(0) = LastSorts(0).Key
                             memIconA = CKG.ValuesA.Icon(LastSorts(0).Key, 0)
                             memIconSizeA = CKG.Cell(LastSorts(0).Key, 0).IconSize
@@ -623,7 +623,7 @@ Namespace Infrastructure
         ''' Failures are ignored so that restoring a remembered cell can never stop the click from
         ''' being handled.
         ''' </summary>
-        Private Sub ReIcon()
+        Private Sub RestoreRememberedIcon()
             Try
                 CKG.ValuesA.Icon(memIconRC(0), memIconRC(1)) = memIconA
                 CKG.DicIconSize.Edit(memIconRC(0), memIconRC(1), CellKind.Cell, memIconSizeA)
