@@ -1150,13 +1150,13 @@ internal partial class FormMain : Form
     /// All or nothing: every entry is validated before any is added, so one rejected entry leaves
     /// the grid unchanged.
     /// </summary>
-    private bool RaltaLiaAddDataFromArrey(string[] arreyValues)
+    private bool RaltaLiaAddDataFromArrey(string[] paths)
     {
         buttonDefault.Focus();
-        foreach (string s0 in arreyValues)
+        foreach (string path in paths)
         {
             // A case-sensitive suffix test. A single shortcut rejects the whole drop.
-            if (s0.EndsWith(".lnk"))
+            if (path.EndsWith(".lnk"))
             {
                 FormInf.ShowDialog(Properties.Resources.Link_files_cannot_be_selected, MessageBoxIcon.Warning, 1500);
                 return false;
@@ -1166,7 +1166,7 @@ internal partial class FormMain : Form
                 // Names are compared by their last path element only, because destinations are
                 // built from that name. For example, C:\A\Photos and D:\B\Photos clash even though
                 // they are different folders (/a/Photos and /b/Photos on Linux).
-                if (KsFunc.GetLastElement(raltaLia1.Values.get_ValueString(i1, 0), Path.DirectorySeparatorChar.ToString()) == KsFunc.GetLastElement(s0, Path.DirectorySeparatorChar.ToString()))
+                if (KsFunc.GetLastElement(raltaLia1.Values.get_ValueString(i1, 0), Path.DirectorySeparatorChar.ToString()) == KsFunc.GetLastElement(path, Path.DirectorySeparatorChar.ToString()))
                 {
                     FormInf.ShowDialog(Properties.Resources.Same_name, MessageBoxIcon.Warning, 1500);
                     return false;
@@ -1174,10 +1174,10 @@ internal partial class FormMain : Form
             }
         }
 
-        foreach (string s0 in arreyValues)
+        foreach (string path in paths)
         {
             raltaLia1.Rows++;
-            raltaLia1.Values[raltaLia1.Rows - 1, 0] = s0;
+            raltaLia1.Values[raltaLia1.Rows - 1, 0] = path;
         }
 
         raltaLia1.Draw();
