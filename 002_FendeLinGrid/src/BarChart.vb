@@ -241,9 +241,9 @@ Public Class BarChart
 
         ' An empty array has an upper bound of -1.
         If ElementsB.GetUpperBound(0) < 0 Then Throw New ArgumentException("Elements is invalid.")
-        ' Minimum greater than Maximum is rejected. The scale range used below is Maximum -
+        ' Minimum not less than Maximum is rejected. The scale range used below is Maximum -
         ' Minimum.
-        If MaximumA - MinimumA < 0 Then Throw New ArgumentException("Maximum or Minimum is invalid.")
+        If MaximumA - MinimumA <= 0 Then Throw New ArgumentException("Maximum or Minimum is invalid.")
 
         'Working copies of ElementsB
         Dim Elements(ElementsB.GetUpperBound(0)) As BarChartElement
@@ -412,6 +412,12 @@ Public Class BarChart
                                     ' the previous bar's top edge, so only the first drawn bar
                                     ' is shortened.
                                     FrameRectangle.Height -= 1
+                                End If
+                            Case Direction.Reverse
+                                If VisibleBar = 0 Then
+                                    FrameRectangle.Height -= 1
+                                Else
+                                    FrameRectangle.Y -= 1
                                 End If
                         End Select
                 End Select
