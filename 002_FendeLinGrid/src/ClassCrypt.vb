@@ -47,14 +47,14 @@ Public Class ClassCrypt
         Array.Copy(cryptBytes, 16, bodyBytes, 0, cryptBytes.Length - 16)
 
         'AES暗号化オブジェクトの作成
-        Dim new_algorithm = New System.Security.Cryptography.AesCryptoServiceProvider() With {
+        Using new_algorithm = New System.Security.Cryptography.AesCryptoServiceProvider() With {
          .KeySize = 256,
          .Key = ResizeKey(Me.key, 32),
          .IV = iv
         }
 
         '解読用オブジェクトの作成
-        Dim decryptor As System.Security.Cryptography.ICryptoTransform =
+        Using decryptor As System.Security.Cryptography.ICryptoTransform =
          new_algorithm.CreateDecryptor()
 
         ' A wrong key or corrupt data usually fails on padding and returns an empty array instead
@@ -66,6 +66,8 @@ Public Class ClassCrypt
         Catch
             Return New Byte() {}
         End Try
+        End Using
+        End Using
     End Function
 
     ''' <summary>
@@ -88,7 +90,7 @@ Public Class ClassCrypt
     ''' <returns>暗号化されたバイト配列</returns>
     Public Function Encrypt(ByVal plainBytes As Byte()) As Byte()
         ' AES暗号化オブジェクトの作成
-        Dim new_algorithm = New System.Security.Cryptography.AesCryptoServiceProvider()
+        Using new_algorithm = New System.Security.Cryptography.AesCryptoServiceProvider()
         new_algorithm.BlockSize = 128
         new_algorithm.KeySize = 256
         new_algorithm.Key = ResizeKey(Me.key, 32)
@@ -97,7 +99,7 @@ Public Class ClassCrypt
         new_algorithm.GenerateIV() '初期化ベクタを作成する
 
         ' 暗号化オブジェクトの作成
-        Dim encryptor As System.Security.Cryptography.ICryptoTransform =
+        Using encryptor As System.Security.Cryptography.ICryptoTransform =
          new_algorithm.CreateEncryptor()
 
         Try
@@ -109,6 +111,8 @@ Public Class ClassCrypt
         Catch
             Return New Byte() {}
         End Try
+        End Using
+        End Using
     End Function
 
     ''' <summary>
