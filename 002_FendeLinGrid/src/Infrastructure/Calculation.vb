@@ -87,7 +87,7 @@ Namespace Infrastructure
                             For i As Integer = 0 To 1
                                 CnTx(i) = CnTx(i).Replace("M", "mod")
                                 With New Calc(CnTx(i), row, col, CKG)
-                                    Prm(i) = .CalcExp
+                                    Prm(i) = Math.Round(.CalcExp)
                                 End With
                             Next
                         End If
@@ -105,7 +105,7 @@ Namespace Infrastructure
                             For i As Integer = 0 To 3
                                 CnTx(i) = CnTx(i).Replace("M", "mod")
                                 With New Calc(CnTx(i), row, col, CKG)
-                                    Prm(i) = .CalcExp
+                                    Prm(i) = Math.Round(.CalcExp)
                                 End With
                             Next
                             ' Only the two corner cells are compared with the current cell.
