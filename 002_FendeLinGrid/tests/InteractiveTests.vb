@@ -227,6 +227,12 @@ Public Class InteractiveTests
         g.CommentPopUp.Hide()
         Assert.Equal({"True", "False", "exited"}, seen)
         Assert.Equal("new", g.Values.Comment(2, 2))
+        ' Opening another cell's comment while one is open stores the open one first.
+        g.CommentPopUp.ShowByIndex(2, 2)
+        g.CommentPopUp.Text = "newer"
+        g.CommentPopUp.ShowByIndex(3, 3)
+        g.CommentPopUp.Hide()
+        Assert.Equal("newer", g.Values.Comment(2, 2))
         ' The keys after it closes reach the grid.
         g.Type(Keys.Down)
         Assert.Equal(3, g.Focusing.Row)

@@ -128,6 +128,8 @@ Namespace Infrastructure
                 Throw New InvalidAccessException(CKG.ResMan.GetString("Err042"))
             End If
 
+            Hide()
+
             ShowRowPos = rowPos
             ShowColPos = colPos
 
@@ -172,6 +174,7 @@ Namespace Infrastructure
 
             ' ShowByPos repeats the bounds and merge checks and sets Row and Col from the cell
             ' itself.
+            Hide()
             ShowRowPos = PosInfoA.RowPos
             ShowColPos = PosInfoA.ColPos
 
@@ -294,6 +297,11 @@ Namespace Infrastructure
                     g.DrawLine(p, ParentAreaRect.Right, ParentAreaRect.Top, CKG.KsFloatingTextBox.Right, CKG.KsFloatingTextBox.Bottom - 4)
                 End If
             End If
+
+            p.Dispose()
+            c.Dispose()
+            AC.Dispose()
+            g.Dispose()
 
         End Sub
 
