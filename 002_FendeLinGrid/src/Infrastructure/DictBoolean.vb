@@ -223,10 +223,15 @@ Friend Class DictBoolean
 
         Else
 
-            ReDim Indexes(DictionaryA.Count)
             ' The keys are copied out first because removing from a Dictionary while enumerating
             ' its Keys throws.
-            DictionaryA.Keys.CopyTo(Indexes, 0)
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column Then
+                ReDim Indexes(DictionaryRC.Count)
+                DictionaryRC.Keys.CopyTo(Indexes, 0)
+            Else
+                ReDim Indexes(DictionaryA.Count)
+                DictionaryA.Keys.CopyTo(Indexes, 0)
+            End If
             For I = 0 To Indexes.GetUpperBound(0)
                 If CkgKsFunc.IsInKeyInt64(Indexes(I), row1, col1, row2, col2, cellTypeA, -1, -1) Then '<------------------------ In
                     Delete(Indexes(I), cellTypeA)
