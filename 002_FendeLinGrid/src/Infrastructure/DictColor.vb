@@ -196,7 +196,7 @@ Friend Class DictColor
         ' Picks the cheaper way to clear a range. When the area (row2 - row1) * (col2 - col1)
         ' exceeds Count * DeleteRatio, the keys are scanned instead of the area. Example: 200
         ' stored cells with DeleteRatio 2 gives 400, so a 30 x 20 area (600) scans the keys.
-        If (DictionaryA.Count * CKG.DeleteRatio) < (row2 - row1) * (col2 - col1) Then
+        If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse (DictionaryA.Count * CKG.DeleteRatio) < (row2 - row1) * (col2 - col1) Then
             For row As Integer = row1 To row2 'High(Delete) Cost.
                 For col As Integer = col1 To col2
                     Call Delete(row, col, cellTypeA)
