@@ -214,8 +214,13 @@ Friend Class DictImage
             Next
         Else
             ' InPosで処理すると、処理中にコレクションを変化させてしまう為、先にKey配列を作成する
-            ReDim Keys(DictionaryA.Count)
-            DictionaryA.Keys.CopyTo(Keys, 0)
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column Then
+                ReDim Keys(DictionaryRC.Count - 1)
+                DictionaryRC.Keys.CopyTo(Keys, 0)
+            Else
+                ReDim Keys(DictionaryA.Count)
+                DictionaryA.Keys.CopyTo(Keys, 0)
+            End If
             For rowA = 0 To Keys.GetUpperBound(0)
                 If CkgKsFunc.IsInKeyInt64(Keys(rowA), row1, col1, row2, col2, cellTypeA, -1, -1) _
                 Then Delete(Keys(rowA), cellTypeA)
