@@ -86,8 +86,8 @@ Friend Class DictIndexToPosition
                 topPosA = CKG.DrawingA.DAT_ArrayCell(CKG.DicGrid.FixedRows, CKG.DicGrid.FixedCols).RowIndex
                 bottomPosA = CKG.DrawingA.DAT_ArrayCell(drawingRowMAx, CKG.DicGrid.FixedCols).RowIndex
                 For i As Integer = CKG.DicGrid.FixedCols To drawingColMAx
-                    If topPosA < CKG.DrawingA.DAT_ArrayCell(0, i).RowIndex Then
-                        topPosA = CKG.DrawingA.DAT_ArrayCell(0, i).RowIndex
+                    If topPosA < CKG.DrawingA.DAT_ArrayCell(CKG.DicGrid.FixedRows, i).RowIndex Then
+                        topPosA = CKG.DrawingA.DAT_ArrayCell(CKG.DicGrid.FixedRows, i).RowIndex
                     End If
                     If bottomPosA > CKG.DrawingA.DAT_ArrayCell(drawingRowMAx, i).RowIndex Then
                         bottomPosA = CKG.DrawingA.DAT_ArrayCell(drawingRowMAx, i).RowIndex
@@ -99,8 +99,8 @@ Friend Class DictIndexToPosition
                 leftPosA = CKG.DrawingA.DAT_ArrayCell(CKG.DicGrid.FixedRows, CKG.DicGrid.FixedCols).ColIndex
                 rightPosA = CKG.DrawingA.DAT_ArrayCell(CKG.DicGrid.FixedRows, drawingColMAx).ColIndex
                 For i As Integer = CKG.DicGrid.FixedRows To drawingRowMAx
-                    If leftPosA < CKG.DrawingA.DAT_ArrayCell(i, 0).ColIndex Then
-                        leftPosA = CKG.DrawingA.DAT_ArrayCell(i, 0).ColIndex
+                    If leftPosA < CKG.DrawingA.DAT_ArrayCell(i, CKG.DicGrid.FixedCols).ColIndex Then
+                        leftPosA = CKG.DrawingA.DAT_ArrayCell(i, CKG.DicGrid.FixedCols).ColIndex
                     End If
                     If rightPosA > CKG.DrawingA.DAT_ArrayCell(i, drawingColMAx).ColIndex Then
                         rightPosA = CKG.DrawingA.DAT_ArrayCell(i, drawingColMAx).ColIndex
