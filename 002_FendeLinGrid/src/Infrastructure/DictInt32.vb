@@ -184,8 +184,13 @@ Friend Class DictInt32
         Else
             ' Keys are copied out first because removing from a Dictionary while enumerating its
             ' Keys throws.
-            ReDim DicKeys(DictionaryA.Count)
-            DictionaryA.Keys.CopyTo(DicKeys, 0)
+            If cellTypeA = CellKind.Cell Then
+                ReDim DicKeys(DictionaryA.Count)
+                DictionaryA.Keys.CopyTo(DicKeys, 0)
+            Else
+                ReDim DicKeys(DictionaryRC.Count)
+                DictionaryRC.Keys.CopyTo(DicKeys, 0)
+            End If
             Dim ii As Int32 = DicKeys.GetUpperBound(0)
             For row = 0 To ii
                 If CkgKsFunc.IsInKeyInt64(DicKeys(row), row1, col1, row2, col2, cellTypeA, -1, -1) Then
