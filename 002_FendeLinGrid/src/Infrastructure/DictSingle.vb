@@ -182,7 +182,7 @@ Friend Class DictSingle
         ' This chooses between walking every position in the range and scanning the stored keys.
         ' For example, 100 stored values with a ratio of 2 give 200, which is less than a 10 by 30
         ' area of 300, so the range is walked.
-        If DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
+        If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
             'ループの回数が少ない場合
             For rowA = row1 To row2
                 For colA = col1 To col2
@@ -191,7 +191,7 @@ Friend Class DictSingle
             Next rowA
         Else
             'データの数が少ない場合
-            ReDim keysA(DictionaryA.Count)
+            ReDim keysA(DictionaryA.Count - 1)
             ' The keys are copied first because entries are removed while the loop runs.
             DictionaryA.Keys.CopyTo(keysA, 0)
             For rowA = 0 To keysA.GetUpperBound(0)
