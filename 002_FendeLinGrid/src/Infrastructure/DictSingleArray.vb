@@ -285,7 +285,7 @@ Namespace Infrastructure
             End Select
 
             '削除地域が多い時は消去対象を作る（Ratio<3の時は逐次削除）
-            If DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
+            If cellTypeA <> CellKind.Cell OrElse DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
                 For Row = row1 To row2
                     For Col = col1 To col2
                         Delete(Row, Col, cellTypeA)
