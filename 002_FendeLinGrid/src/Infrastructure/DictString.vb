@@ -279,6 +279,17 @@ Friend Class DictString
 
             Next
 
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column Then
+                ReDim key(DictionaryRC.Count - 1)
+                DictionaryRC.Keys.CopyTo(key, 0)
+
+                For i As Integer = 0 To key.GetUpperBound(0)
+                    If CkgKsFunc.IsInKeyInt64(key(i), row1, col1, row2, col2, cellTypeA) Then
+                        Delete(key(i), cellTypeA)
+                    End If
+                Next
+            End If
+
         End If
 
     End Sub
