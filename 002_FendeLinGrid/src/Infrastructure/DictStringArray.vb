@@ -215,7 +215,7 @@ Friend Class DictStringArray
             Next
         Else
             ' Keys are copied first because entries are removed during the scan.
-            ReDim tmpArray(DictionaryA.Count)
+            ReDim tmpArray(DictionaryA.Count - 1)
             DictionaryA.Keys.CopyTo(tmpArray, 0)
             For childrowA = 0 To tmpArray.GetUpperBound(0)
                 If CkgKsFunc.IsInKeyInt64(tmpArray(childrowA), row1, col1, row2, col2, cellTypeA, -1, -1) Then
