@@ -183,10 +183,10 @@ Namespace Infrastructure
             End Select
 
             ' Picks between visiting every position in the rectangle and scanning the stored cell
-            ' keys. The area is (row2 - row1) * (col2 - col1), so it is 0 for Row and Column
-            ' deletes, which therefore always scan. Example: 100 entries, ratio 2, rows 0-9 and
+            ' keys. Row and Column deletes always visit every position, because their entries are
+            ' not in the cell dictionary. Example: 100 entries, ratio 2, rows 0-9 and
             ' columns 0-29 give 200 < 261, so every position is visited.
-            If DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
                 For rowA As Integer = row1 To row2
                     For col3 As Integer = col1 To col2
                         Delete(rowA, col3, cellTypeA)
