@@ -400,7 +400,9 @@ Partial Public Class Drawing
         ' centred in the area instead. At 3 or less nothing is drawn, yet the width is still
         ' returned.
         If DI_IconRect.Height >= 8 Then
-            BGraphics.DrawImage(rectStyle.Icon.ToBitmap(), DI_IconRect)
+            Using DI_Bitmap As Bitmap = rectStyle.Icon.ToBitmap()
+                BGraphics.DrawImage(DI_Bitmap, DI_IconRect)
+            End Using
         ElseIf DI_IconRect.Height > 3 Then  '描画領域が狭い時
             DI_IconRect.X = ValueAreaRect.Left + CInt((ValueAreaRect.Width - 3) / 2)
             DI_IconRect.Y = ValueAreaRect.Top + CInt((ValueAreaRect.Height - 3) / 2)
@@ -596,6 +598,7 @@ Partial Public Class Drawing
         DF_PenBottom.Dispose()
         DOF_PenBottom.Dispose()
         DOF_PenRight.Dispose()
+        DF_PenShadow.Dispose()
         DC_SolidBrush.Dispose()
         DC_Pen.Dispose()
         DI_SolidBrush.Dispose()
