@@ -79,7 +79,7 @@ Partial Public Class Drawing
                                 Case ScrollEventType.LargeDecrement
                                     intLargeDecrementIndex = Me.PreviewLargeDecrementCol(Me.CKG.DicGrid.LeftCol)
                                 Case ScrollEventType.LargeIncrement
-                                    intLargeDecrementIndex = Me.ScrollIndexA.ColLineNumber(Me.CKG.DicGrid.LeftCol) + CKG.SeenColLines - 2
+                                    intLargeDecrementIndex = Me.ScrollIndexA.Col(Me.ScrollIndexA.ColLineNumber(Me.CKG.DicGrid.LeftCol) + CKG.SeenColLines - 2)
                             End Select
                             ' Exit Select leaves the Select on HvForEvents, so drawing and the tip
                             ' are skipped but IsNowScrolling is still cleared below.
