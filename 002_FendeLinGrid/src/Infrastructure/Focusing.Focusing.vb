@@ -962,6 +962,9 @@ Namespace Infrastructure
                                 If iTemp >= 0 AndAlso iTemp2 >= 0 AndAlso
                                    CKG.DicCanFocus.GetValue(iTemp, iTemp2, CellKind.Cell) = False Then
                                     IsNowSetingFocus = False
+                                    If WaitCursorShown Then
+                                        CKG.Cursor = TempCursor
+                                    End If
                                     Throw New InvalidAccessException(CKG.ResMan.GetString("Err033"))
                                 End If
                             Next
@@ -1442,7 +1445,7 @@ Namespace Infrastructure
                 ' CalcFocusArea is reused for the cut/copy range. Its main-position and frame
                 ' outputs here are only for this drawing call.
                 CalcFocusArea(CutCopyData.CutCopyArea, CutCopyFocusArea, LastMainRowPosA, LastMainColPosA, LastFrameShowA)
-                CKG_Drawing.DrawFocusRect(CutCopyFocusArea, LastFrameShowA, Color.Red, LastDFRRectangleA, RectLineWidthA, FillA)
+                CKG_Drawing.DrawFocusRect(CutCopyFocusArea, LastFrameShowA, CutCopyFlameColorA, LastDFRRectangleA, RectLineWidthA, FillA)
             End If
 
             DrawEditer()
@@ -3326,8 +3329,7 @@ Namespace Infrastructure
 
         End Function
         ''' <summary>
-        ''' Nearest visible column to the left whose cell in the current focus row can take focus;
-        ''' -1 if none.
+        ''' Nearest column to the left that is visible and column-focusable; -1 if none.
         ''' </summary>
         Friend Function LeftNextCol(ByVal Col As Integer) As Integer
             Dim flgA As Boolean = False
@@ -3335,7 +3337,7 @@ Namespace Infrastructure
             flgA = False
             Dim retA As Integer = Col - 1
             For iTempA = retA To CKG.DicGrid.FixedCols Step -1
-                If CKG.DicVisible.GetValue(-1, iTempA, CellKind.Column) AndAlso CKG.DicCanFocus.GetValue(Me.Row, iTempA, CellKind.Cell) = True Then
+                If CKG.DicVisible.GetValue(-1, iTempA, CellKind.Column) AndAlso CKG.DicCanFocus.GetValue(-1, iTempA, CellKind.Column) = True Then
                     retA = iTempA
                     flgA = True
                     Exit For
