@@ -660,7 +660,9 @@ Public Class KsClipboard
 			fs.Dispose()
 
 			' Offsets from row1 and col1 index the saved block, so the target rectangle is
-			' expected to be no larger than maxM by maxN.
+			' clipped to maxM by maxN.
+			If row2 > row1 + maxM - 1 Then row2 = row1 + maxM - 1
+			If col2 > col1 + maxN - 1 Then col2 = col1 + maxN - 1
 			For rowI = row1 To row2
 				For colJ = col1 To col2
 
