@@ -353,7 +353,7 @@ Public Class Mouse
                     GraphicA = CKG.CreateGraphics
                     ' The pen and graphics are created and disposed on every move.
                     PenA = New Pen(LineColorA, LineWidthA)
-                    PenA.DashStyle = Drawing2D.DashStyle.Dash
+                    PenA.DashStyle = LineDashStyleA
                     Select Case Split
                         Case HV.Vertical
                             GraphicA.DrawLine(PenA, NewMousePointA.X, CKG.DrawingA.DAT_GridFlameStyle.AreaRect.Top, _
