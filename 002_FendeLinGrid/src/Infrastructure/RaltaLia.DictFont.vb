@@ -216,7 +216,9 @@ Namespace Infrastructure
             ' row1) * (col2 - col1), every position is visited; otherwise the stored keys are
             ' scanned. Example: 20 entries with DeleteRatio 10 give 200, against 900 for rows 0 to
             ' 30 and columns 0 to 30.
-            If DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
+            ' Row and column kinds are always walked, since their settings are not in DictionaryA.
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse
+               DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
                 ' Both bounds are inclusive.
                 For Row As Integer = row1 To row2
                     For Col As Integer = col1 To col2
