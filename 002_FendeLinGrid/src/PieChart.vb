@@ -270,7 +270,7 @@ Public Class PieChart
             If i = Elm.GetUpperBound(0) Then
                 sweepDegree = 360 - startDegree
             Else
-                sweepDegree = 360 * Elm(i).Value / sum
+                sweepDegree = 360.0 * Elm(i).Value / sum
             End If
             ' Keeps the running angle from passing a full turn because of floating-point error.
             If startDegree + sweepDegree > 360 Then

@@ -207,6 +207,11 @@ Public Class DataTests
             Assert.Equal(Color.White.ToArgb, b.GetPixel(5, 10).ToArgb)
             Assert.Equal(Color.Blue.ToArgb, p.GetPixel(150, 100).ToArgb)
         End Using
+        ' Values in the millions are drawn in the same shares.
+        pc.Elements(0).Value = 10000000 : pc.Elements(1).Value = 30000000
+        Using p As Bitmap = pc.DrawImage()
+            Assert.Equal(Color.Blue.ToArgb, p.GetPixel(150, 100).ToArgb)
+        End Using
     End Sub
 
     <Fact>
