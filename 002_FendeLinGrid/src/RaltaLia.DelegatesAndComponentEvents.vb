@@ -143,7 +143,7 @@ Partial Public Class RaltaLia
                 Col(FocusingA.IndexForPos.Col1).Add(FocusingA.IndexForPos.Col2 - FocusingA.IndexForPos.Col1 + 1)
                 DrawingA.Draw()
             Case "DelRow"
-                Dim Last As Boolean = FocusingA.IndexForPos.Row2 = DicGrid.Cols - 1
+                Dim Last As Boolean = FocusingA.IndexForPos.Row2 = DicGrid.Rows - 1
                 FocusingA.HideEditer(True)
                 Me(FocusingA.IndexForPos.Row1, FocusingA.IndexForPos.Row2).Remove()
                 If Last Then FocusingA.SetNoFocus()
