@@ -219,6 +219,7 @@ Partial Public Class RaltaLia
         Dim hv As HV
         Select Case sender.GetType.Name
             Case "VScrollBar"
+                hv = HV.Vertical
                 ' The tip label is hidden only when the pointer leaves the vertical bar.
                 LabelTip.Hide()
             Case "HScrollBar"
