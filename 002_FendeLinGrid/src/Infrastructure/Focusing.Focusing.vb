@@ -990,6 +990,9 @@ Namespace Infrastructure
                             If iTemp >= 0 AndAlso
                                CKG.DicCanFocus.GetValue(-1, iTemp, CellKind.Column) = False Then
                                 IsNowSetingFocus = False
+                                If WaitCursorShown Then
+                                    CKG.Cursor = TempCursor
+                                End If
                                 Throw New InvalidAccessException(CKG.ResMan.GetString("Err033"))
                             End If
                         Next
@@ -1014,6 +1017,9 @@ Namespace Infrastructure
                             If iTemp >= 0 AndAlso
                                CKG.DicCanFocus.GetValue(iTemp, -1, CellKind.Row) = False Then
                                 IsNowSetingFocus = False
+                                If WaitCursorShown Then
+                                    CKG.Cursor = TempCursor
+                                End If
                                 Throw New InvalidAccessException(CKG.ResMan.GetString("Err033"))
                             End If
                         Next
