@@ -193,9 +193,10 @@ Friend Class DictColor
                 Exit Sub
         End Select
 
-        ' Picks the cheaper way to clear a range. When the area (row2 - row1) * (col2 - col1)
-        ' exceeds Count * DeleteRatio, the keys are scanned instead of the area. Example: 200
-        ' stored cells with DeleteRatio 2 gives 400, so a 30 x 20 area (600) scans the keys.
+        ' Picks how to clear a range. Row and column deletes, and cell areas (row2 - row1) *
+        ' (col2 - col1) over Count * DeleteRatio, visit every position; smaller areas scan the
+        ' stored cell keys. Example: 200 stored cells with DeleteRatio 2 gives 400, so a 30 x 20
+        ' area (600) visits every position.
         If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse (DictionaryA.Count * CKG.DeleteRatio) < (row2 - row1) * (col2 - col1) Then
             For row As Integer = row1 To row2 'High(Delete) Cost.
                 For col As Integer = col1 To col2
