@@ -266,10 +266,15 @@ Friend Class DictString
             ' ݕȂZʂlق
 
             ' key
-            ReDim key(DictionaryA.Count)
             ' Keys are copied into an array first because removing entries while enumerating Keys
             ' throws.
-            DictionaryA.Keys.CopyTo(key, 0)
+            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column Then
+                ReDim key(DictionaryRC.Count - 1)
+                DictionaryRC.Keys.CopyTo(key, 0)
+            Else
+                ReDim key(DictionaryA.Count)
+                DictionaryA.Keys.CopyTo(key, 0)
+            End If
 
             For i As Integer = 0 To key.GetUpperBound(0)
 
@@ -278,17 +283,6 @@ Friend Class DictString
                 End If
 
             Next
-
-            If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column Then
-                ReDim key(DictionaryRC.Count - 1)
-                DictionaryRC.Keys.CopyTo(key, 0)
-
-                For i As Integer = 0 To key.GetUpperBound(0)
-                    If CkgKsFunc.IsInKeyInt64(key(i), row1, col1, row2, col2, cellTypeA) Then
-                        Delete(key(i), cellTypeA)
-                    End If
-                Next
-            End If
 
         End If
 
