@@ -232,6 +232,7 @@ Public Class DataTests
         g.FixedRows = 1
         g.Sorting.SortByMouse = SortByMouseMethods.Vertical
         g.Sorting.SortTypeByMouse = SortType.ByString
+        g.Values.Icon(0, 0) = SystemIcons.Information ' not the clicked header: no click may take it
         g.Draw()
         ' Fixed cells have no InnerRect; the header lies just above row 1.
         Dim r = g.Cell(1, 1).InnerRect, down = GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -241,6 +242,7 @@ Public Class DataTests
             Assert.Equal(expected, String.Join(",", Enumerable.Range(0, 4).Select(Function(i) g.Values(i, 1))))
         Next
         Assert.NotNull(g.Values.Icon(0, 1))
+        Assert.NotNull(g.Values.Icon(0, 0))
         g.FindForm.Dispose()
     End Sub
 End Class

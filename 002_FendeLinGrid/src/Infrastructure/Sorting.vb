@@ -621,9 +621,10 @@ Namespace Infrastructure
         End Sub
         ''' <summary>
         ''' Failures are ignored so that restoring a remembered cell can never stop the click from
-        ''' being handled.
+        ''' being handled. A row of -1 means that no icon is remembered.
         ''' </summary>
         Private Sub RestoreRememberedIcon()
+            If memIconRC(0) = -1 Then Return
             Try
                 CKG.ValuesA.Icon(memIconRC(0), memIconRC(1)) = memIconA
                 CKG.DicIconSize.Edit(memIconRC(0), memIconRC(1), CellKind.Cell, memIconSizeA)
@@ -631,10 +632,11 @@ Namespace Infrastructure
 
             End Try
             memIconA = Nothing
+            memIconRC(0) = -1
         End Sub
         Private memIconA As Icon = Nothing
         Private memIconSizeA As IconSizes
-        Private memIconRC(1) As Integer
+        Private memIconRC() As Integer = {-1, 0}
 
 #End Region
 
