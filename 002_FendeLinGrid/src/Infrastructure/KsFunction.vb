@@ -596,7 +596,7 @@ Namespace Infrastructure
 
                 Do
 
-                    If order = SortOrder.Descending Then
+                    If order = SortOrder.Ascending Then
 
                         Select Case sortType
                             Case SortType.ByNumber
