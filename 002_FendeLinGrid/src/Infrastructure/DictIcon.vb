@@ -160,9 +160,9 @@ Namespace Infrastructure
 			End Select
 
 			Dim keys(-1) As Int64
-			' Chooses between visiting every index in the range and scanning the stored cell keys.
-			' It compares the stored count times DeleteRatio with the range area.
-			If DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
+			' Row and column deletes visit every index in the range, since only cell keys are
+			' scanned. For cells it compares the stored count times DeleteRatio with the range area.
+			If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse DictionaryA.Count * CKG.DeleteRatio < (row2 - row1) * (col2 - col1) Then
 				For row As Integer = row1 To row2
 					For col As Integer = col1 To col2
 						Delete(row, col, cellTypeA)

@@ -204,10 +204,11 @@ Friend Class DictStringArray
                 Exit Sub
         End Select
 
-        ' Deletes index by index when DictionaryA.Count * DeleteRatio is below (row2 - row1) *
+        ' Row and column deletes go index by index, since only cell keys are tested below. Cells
+        ' go index by index when DictionaryA.Count * DeleteRatio is below (row2 - row1) *
         ' (col2 - col1). Otherwise it tests every stored key. With 100 entries and ratio 2, rows
         ' 0..10 by columns 0..30 give 200 < 300, so the index loop runs.
-        If (DictionaryA.Count * CKG.DeleteRatio) < ((row2 - row1) * (col2 - col1)) Then
+        If cellTypeA = CellKind.Row OrElse cellTypeA = CellKind.Column OrElse (DictionaryA.Count * CKG.DeleteRatio) < ((row2 - row1) * (col2 - col1)) Then
             For childrowA = row1 To row2
                 For ChildColA = col1 To col2
                     Delete(childrowA, ChildColA, cellTypeA)
