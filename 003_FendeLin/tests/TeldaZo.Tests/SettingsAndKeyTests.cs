@@ -177,6 +177,25 @@ public class SettingsAndKeyTests : IDisposable
     }
 
     [Fact]
+    [Fact]
+    public void EnterWithADriveRoot_OpensTheSaveDialogInIt()
+    {
+        string root = Path.GetPathRoot(_dir);
+        using FormMain form = new();
+        form.Show();
+        SaveFileDialog dialog = (SaveFileDialog)typeof(FormMain).GetField("saveFileDialog1", Any).GetValue(form);
+        using System.Windows.Forms.Timer timer = new() { Interval = 300 };
+        timer.Tick += (_, _) =>
+        {
+            timer.Stop();
+            ((Button)typeof(FileDialog).GetField("cancelButton", Any).GetValue(dialog)).PerformClick();
+        };
+        timer.Start();
+        Assert.True((bool)typeof(FormMain).GetMethod("RaltaLiaAddDataFromArrey", Any).Invoke(form, new object[] { new[] { root } }));
+        typeof(FormMain).GetMethod("MakeByButtonEnt", Any).Invoke(form, null);
+        Assert.Equal(root, dialog.InitialDirectory);
+    }
+
     public void CheckUpdateInf_IsTrueOnlyForANewerVersionFlaggedStar()
     {
         ClassTeldaZo.Is_in_debug_mode = true;

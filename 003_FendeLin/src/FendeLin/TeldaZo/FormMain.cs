@@ -205,7 +205,7 @@ internal partial class FormMain : Form
             }
 
             saveFileDialog1.Title = Properties.Resources.Set_the_file_name;
-            saveFileDialog1.InitialDirectory = dir1.Parent.FullName;
+            saveFileDialog1.InitialDirectory = dir1.Parent?.FullName ?? dir1.FullName; // a drive root has no parent
             saveFileDialog1.FilterIndex = 1;
 
             if (saveFileDialog1.ShowDialog() == DialogResult.OK)
@@ -257,7 +257,7 @@ internal partial class FormMain : Form
             // With several rows, a folder is chosen and each destination is that folder plus the
             // row's last path element, with the extension applied by AddExtension; for example,
             // D:\Out and C:\Work\Photos give D:\Out\Photos.
-            folderBrowserDialog1.InitialDirectory = dir1.Parent.FullName;
+            folderBrowserDialog1.InitialDirectory = dir1.Parent?.FullName ?? dir1.FullName; // a drive root has no parent
             if (folderBrowserDialog1.ShowDialog() == DialogResult.OK)
             {
                 string destFilePath;
