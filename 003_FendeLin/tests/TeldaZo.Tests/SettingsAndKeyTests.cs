@@ -124,7 +124,7 @@ public class SettingsAndKeyTests : IDisposable
         Assert.False((bool)add.Invoke(form, new object[] { new[] { Path.Combine(_dir, "b", "Photos") } }));
     }
 
-    /// <summary>Runs FormMain's drop job on the given folder; each FormMsgBox is answered with the named button and its text kept.</summary>
+    /// <summary>Runs FormMain's drop job on the given folder; each FormMsgBox is answered with the named button and its text kept, and a Cancel button shown beside it noted.</summary>
     private static List<string> RunDropJob(FormMain form, string folder, string button)
     {
         List<string> shown = new();
@@ -134,6 +134,7 @@ public class SettingsAndKeyTests : IDisposable
             foreach (FormMsgBox box in Application.OpenForms.OfType<FormMsgBox>().Where(f => f.Visible).ToList())
             {
                 shown.Add(box.Msg_Message);
+                if (((Button)typeof(FormMain).GetField("buttonC", Any).GetValue(form)).Visible) shown.Add("Cancel shown");
                 ((Button)typeof(FormMsgBox).GetField(button, Any).GetValue(box)).PerformClick();
             }
         };
@@ -177,7 +178,6 @@ public class SettingsAndKeyTests : IDisposable
     }
 
     [Fact]
-    [Fact]
     public void EnterWithADriveRoot_OpensTheSaveDialogInIt()
     {
         string root = Path.GetPathRoot(_dir);
@@ -196,6 +196,7 @@ public class SettingsAndKeyTests : IDisposable
         Assert.Equal(root, dialog.InitialDirectory);
     }
 
+    [Fact]
     public void CheckUpdateInf_IsTrueOnlyForANewerVersionFlaggedStar()
     {
         ClassTeldaZo.Is_in_debug_mode = true;

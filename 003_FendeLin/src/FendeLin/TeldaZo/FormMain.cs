@@ -845,7 +845,8 @@ internal partial class FormMain : Form
     {
         buttonDefault.Focus();
         buttonEnt.Visible = false;
-        buttonC.Visible = true;
+        // Cancel stays hidden: only the ISO jobs take a cancellation, and a ZIP or 7z job runs to its end.
+        buttonC.Visible = false;
         SetButtonEjectSize();
         SetButtonEjectSize();
         progressBar1.Value = 0;
@@ -1019,8 +1020,8 @@ internal partial class FormMain : Form
     //---------------------
     private void FormMain_FormClosed(object sender, FormClosedEventArgs e)
     {
-        // buttonC is visible only while a job is running. It is set true by the Make methods and
-        // false in their finally blocks.
+        // buttonC is visible only while an ISO job is running. It is set true by MakeIso1 and
+        // MakeIso2 and false in their finally blocks.
         if (buttonC.Visible)
         {
             CancelMakeIso1();
